@@ -49,7 +49,7 @@ Public Class Host
         End If
 
         ' The starthtimer call marks the page as a limit countdown rather than the download form.
-        If Text.RegularExpressions.Regex.IsMatch(page.Html, ">starthtimer\(\)") Then
+        If System.Text.RegularExpressions.Regex.IsMatch(page.Html, ">starthtimer\(\)") Then
             Dim timerRegex As Regex = New Regex("timerend=d\.getTime\(\)\+(\d+)", RegexOptions.None)
             Dim matches As MatchCollection = timerRegex.Matches(page.Html)
             For Each timerMatch As Object In matches
@@ -67,7 +67,7 @@ Public Class Host
 
             r.Problem = Host.Problems.LimitReached
             Return r
-        ElseIf Text.RegularExpressions.Regex.IsMatch(page.Html, "You are currently downloading") Then
+        ElseIf System.Text.RegularExpressions.Regex.IsMatch(page.Html, "You are currently downloading") Then
             dl.Log.Add(New Plugin.LogEntry(Plugin.Log.Satus.Queue, "You are currently downloading a file", Color.IndianRed))
             r.Problem = Host.Problems.LimitReached
             Return r
@@ -132,7 +132,7 @@ Public Class Host
         If page.Response.ContentType.StartsWith("text/html") Then
             Dim stream As New IO.StreamReader(page.Response.GetResponseStream)
             page.Html = stream.ReadToEnd
-            If Text.RegularExpressions.Regex.IsMatch(page.Html, ">starthtimer\(\)") Then
+            If System.Text.RegularExpressions.Regex.IsMatch(page.Html, ">starthtimer\(\)") Then
                 Dim timerRegex As Regex = New Regex("timerend=d\.getTime\(\)\+(\d+)", RegexOptions.None)
                 Dim matches As MatchCollection = timerRegex.Matches(page.Html)
                 For Each timerMatch As Object In matches
@@ -147,7 +147,7 @@ Public Class Host
 
                 r.Problem = Host.Problems.LimitReached
                 Return r
-            ElseIf Text.RegularExpressions.Regex.IsMatch(page.Html, "You are currently downloading") Then
+            ElseIf System.Text.RegularExpressions.Regex.IsMatch(page.Html, "You are currently downloading") Then
                 dl.Log.Add(New Plugin.LogEntry(Plugin.Log.Satus.Queue, "You are currently downloading a file"))
                 r.Problem = Host.Problems.LimitReached
                 Return r
