@@ -1,0 +1,29 @@
+' Stand-in for depositfiles.com: http://depositfiles.com/files/ID (also /en/files/ID).
+' The file's page offers a regular download (POST gateway_result=1), whose page holds the download address.
+Public Class DepositFiles
+    Inherits Site
+
+    Public Sub New(ByVal settings As Settings)
+        MyBase.New(settings)
+    End Sub
+
+    Public Overrides Function Answer(ByVal request As Request) As Response
+        Dim path As String = If(request.Path.StartsWith("en/"), request.Path.Substring(3), request.Path)
+        If path.StartsWith("files/") Then
+            Dim file As IO.FileInfo = Hosted(path.Substring(6).TrimEnd("/"c))
+            If file Is Nothing Then Return Page("DepositFiles", "<p>Such file does not exist or it has been removed for infringement of copyrights.</p>")
+            Dim body As String = "<div class=""file_name"">File name: <b title=""" & file.Name & """>" & file.Name & "</b></div><p>File size: " & Size(file) & "</p>" & vbLf
+            If request.Form("gateway_result") = "1" Then
+                body &= "<div id=""download_url"" style=""display:none;"">" & vbLf &
+                    "<form action=""http://fileshare1.depositfiles.com/auth-" & Issue(file.Name) & "/" & file.Name & """ method=""get"">" &
+                    "<input type=""submit"" value=""Download the file"" /></form></div>"
+            Else
+                body &= "<form action=""/en/files/" & file.Name & """ method=""post""><input type=""hidden"" name=""gateway_result"" value=""1"" />" &
+                    "<input type=""submit"" value=""Regular download"" /></form>"
+            End If
+            Return Page("DepositFiles - " & file.Name, body)
+        End If
+        If path.StartsWith("auth-") Then Return Release(path.Substring(5))
+        Return NotFound()
+    End Function
+End Class

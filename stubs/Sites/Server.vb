@@ -1,0 +1,79 @@
+' Stand-in for the hosters' websites: the HTTP proxy on 127.0.0.1 that the plug-ins' requests reach
+' through the runtime's proxy setting; each request is answered by the site that its host names.
+Imports System.IO
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Threading
+
+Public Class Server
+    Implements IDisposable
+
+    Private ReadOnly listener As TcpListener
+    Private ReadOnly sites As New Dictionary(Of String, Site)(StringComparer.OrdinalIgnoreCase)
+
+    ''' <summary>Listens on the settings' port (0: a free one, see Port).</summary>
+    Public Sub New(ByVal settings As Settings)
+        sites("fast-load.net") = New FastLoad(settings)
+        sites("shragle.com") = New Shragle(settings)
+        sites("bluehost.to") = New Bluehost(settings)
+        sites("depositfiles.com") = New DepositFiles(settings)
+        sites("hotfile.com") = New Hotfile(settings)
+        sites("shareplace.com") = New Shareplace(settings)
+        listener = New TcpListener(IPAddress.Loopback, settings.Port)
+        listener.Start()
+        Dim accepting As New Thread(AddressOf Accept) With {.IsBackground = True}
+        accepting.Start()
+    End Sub
+
+    Public ReadOnly Property Port As Integer
+        Get
+            Return CType(listener.LocalEndpoint, IPEndPoint).Port
+        End Get
+    End Property
+
+    Private Sub Accept()
+        Try
+            Do
+                Dim client As TcpClient = listener.AcceptTcpClient()
+                Dim serving As New Thread(Sub() Serve(client)) With {.IsBackground = True}
+                serving.Start()
+            Loop
+        Catch ex As SocketException
+        Catch ex As ObjectDisposedException
+        End Try
+    End Sub
+
+    Private Sub Serve(ByVal client As TcpClient)
+        Using client
+            Try
+                Dim stream As Stream = client.GetStream()
+                Dim request As Request = Request.Read(stream, "http")
+                If request Is Nothing Then Return
+                Dim reply As Response = Answer(request)
+                Console.WriteLine(Date.Now.ToString("HH:mm:ss") & " " & request.Method & " " & request.Url.ToString() & " -> " & reply.Status)
+                reply.Write(stream)
+            Catch ex As IOException
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>The answer of the site that the request's host belongs to.</summary>
+    Public Function Answer(ByVal request As Request) As Response
+        Dim labels As String() = request.Url.Host.Split("."c)
+        Dim domain As String = String.Join(".", labels.Skip(Math.Max(labels.Length - 2, 0)))
+        Dim site As Site = Nothing
+        If Not sites.TryGetValue(domain, site) Then
+            Return New Response With {.Status = "502 Bad Gateway", .Body = Text.Encoding.UTF8.GetBytes("No site answers as " & request.Url.Host)}
+        End If
+        Try
+            Return site.Answer(request)
+        Catch ex As Exception
+            Console.Error.WriteLine(request.Url.ToString() & ": " & ex.ToString())
+            Return New Response With {.Status = "500 Internal Server Error"}
+        End Try
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        listener.Stop()
+    End Sub
+End Class

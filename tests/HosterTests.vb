@@ -1,0 +1,47 @@
+Imports System.IO
+Imports Xunit
+
+<Collection("sites")>
+Public Class HosterTests
+
+    Private ReadOnly sites As SitesFixture
+
+    Public Sub New(ByVal sites As SitesFixture)
+        Me.sites = sites
+    End Sub
+
+    <Theory>
+    <InlineData("http://www.fast-load.net/index.php?pid=film.avi")>
+    <InlineData("http://www.shragle.com/files/film.avi")>
+    <InlineData("http://bluehost.to/file/film.avi")>
+    <InlineData("http://depositfiles.com/files/film.avi")>
+    <InlineData("http://hotfile.com/dl/film.avi/")>
+    <InlineData("http://www.shareplace.com/?film.avi/film.avi.html")>
+    Public Sub TheLinkGivesTheHostedFile(ByVal link As String)
+        Dim run As Manager.HostRun = sites.Fetch(link, SitesFixture.CaptchaCode & vbLf)
+        Assert.Equal("film.avi", run.FileName)
+        Assert.Equal(sites.Film, File.ReadAllBytes(run.SavedFile))
+    End Sub
+
+    ''' <summary>"Offline" where CheckOnline tells it, else the Problem that GetReponse returns.</summary>
+    <Theory>
+    <InlineData("http://www.fast-load.net/index.php?pid=gone.avi", "Offline")>
+    <InlineData("http://www.shragle.com/files/gone.avi", "Offline")>
+    <InlineData("http://bluehost.to/file/gone.avi", "Offline")>
+    <InlineData("http://depositfiles.com/files/gone.avi", "Offline")>
+    <InlineData("http://hotfile.com/dl/gone.avi/", "NoServer")>
+    <InlineData("http://www.shareplace.com/?gone.avi/gone.avi.html", "HostNotReacable")>
+    Public Sub AMissingFileEndsInThePluginsNotFoundResult(ByVal link As String, ByVal expected As String)
+        Dim run As Manager.HostRun = sites.Fetch(link)
+        Assert.Equal(expected, If(run.Online, run.Result.Problem.ToString(), "Offline"))
+        Assert.Null(run.SavedFile)
+    End Sub
+
+    <Fact>
+    Public Sub AWrongCaptchaCodeOnFastLoadIsWrongCaptchaCode()
+        Dim run As Manager.HostRun = sites.Fetch("http://www.fast-load.net/index.php?pid=film.avi", "wrong" & vbLf)
+        Assert.Equal(Plugin.Host.Problems.WrongCaptchaCode, run.Result.Problem)
+        Assert.Null(run.SavedFile)
+    End Sub
+
+End Class
