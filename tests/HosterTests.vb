@@ -17,6 +17,12 @@ Public Class HosterTests
     <InlineData("http://depositfiles.com/files/film.avi")>
     <InlineData("http://hotfile.com/dl/film.avi/")>
     <InlineData("http://www.shareplace.com/?film.avi/film.avi.html")>
+    <InlineData("http://www.filefactory.com/file/film.avi/")>
+    <InlineData("http://www.zshare.net/download/film.avi/")>
+    <InlineData("http://yourfiles.biz/?d=film.avi")>
+    <InlineData("http://netload.in/dateifilm.avi.htm")>
+    <InlineData("http://qshare.com/get/film.avi/film.avi.html")>
+    <InlineData("http://uploaded.to/file/film.avi")>
     Public Sub TheLinkGivesTheHostedFile(ByVal link As String)
         Dim run As Manager.HostRun = sites.Fetch(link, SitesFixture.CaptchaCode & vbLf)
         Assert.Equal("film.avi", run.FileName)
@@ -31,16 +37,24 @@ Public Class HosterTests
     <InlineData("http://depositfiles.com/files/gone.avi", "Offline")>
     <InlineData("http://hotfile.com/dl/gone.avi/", "NoServer")>
     <InlineData("http://www.shareplace.com/?gone.avi/gone.avi.html", "HostNotReacable")>
+    <InlineData("http://www.filefactory.com/file/gone.avi/", "Offline")>
+    <InlineData("http://www.zshare.net/download/gone.avi/", "Offline")>
+    <InlineData("http://yourfiles.biz/?d=gone.avi", "Offline")>
+    <InlineData("http://netload.in/dateigone.avi.htm", "Offline")>
+    <InlineData("http://qshare.com/get/gone.avi/gone.avi.html", "Offline")>
+    <InlineData("http://uploaded.to/file/gone.avi", "Offline")>
     Public Sub AMissingFileEndsInThePluginsNotFoundResult(ByVal link As String, ByVal expected As String)
         Dim run As Manager.HostRun = sites.Fetch(link)
         Assert.Equal(expected, If(run.Online, run.Result.Problem.ToString(), "Offline"))
         Assert.Null(run.SavedFile)
     End Sub
 
-    <Fact>
-    Public Sub AWrongCaptchaCodeOnFastLoadIsWrongCaptchaCode()
-        Dim run As Manager.HostRun = sites.Fetch("http://www.fast-load.net/index.php?pid=film.avi", "wrong" & vbLf)
-        Assert.Equal(Plugin.Host.Problems.WrongCaptchaCode, run.Result.Problem)
+    <Theory>
+    <InlineData("http://www.fast-load.net/index.php?pid=film.avi", Plugin.Host.Problems.WrongCaptchaCode)>
+    <InlineData("http://netload.in/dateifilm.avi.htm", Plugin.Host.Problems.SolveCaptcha)>
+    Public Sub AWrongCaptchaCodeGivesNoFile(ByVal link As String, ByVal expected As Plugin.Host.Problems)
+        Dim run As Manager.HostRun = sites.Fetch(link, "wrong" & vbLf)
+        Assert.Equal(expected, run.Result.Problem)
         Assert.Null(run.SavedFile)
     End Sub
 

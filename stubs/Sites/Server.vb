@@ -19,6 +19,12 @@ Public Class Server
         sites("depositfiles.com") = New DepositFiles(settings)
         sites("hotfile.com") = New Hotfile(settings)
         sites("shareplace.com") = New Shareplace(settings)
+        sites("filefactory.com") = New FileFactory(settings)
+        sites("zshare.net") = New ZShare(settings)
+        sites("yourfiles.biz") = New YourFiles(settings)
+        sites("netload.in") = New NetLoad(settings)
+        sites("qshare.com") = New QShare(settings)
+        sites("uploaded.to") = New Uploaded(settings)
         listener = New TcpListener(IPAddress.Loopback, settings.Port)
         listener.Start()
         Dim accepting As New Thread(AddressOf Accept) With {.IsBackground = True}

@@ -1,0 +1,20 @@
+' Stand-in for uploaded.to: http://uploaded.to/file/ID
+' The free download's form points at a download server, reached after the page's countdown.
+Public Class Uploaded
+    Inherits Site
+
+    Public Sub New(ByVal settings As Settings)
+        MyBase.New(settings)
+    End Sub
+
+    Public Overrides Function Answer(ByVal request As Request) As Response
+        If request.Path.StartsWith("dl/") Then Return Release(request.Path.Substring(3))
+        If Not request.Path.StartsWith("file/") Then Return NotFound()
+        Dim file As IO.FileInfo = Hosted(request.Path.Substring(5).TrimEnd("/"c))
+        If file Is Nothing Then Return Page("uploaded.to", "<p>File doesn't exist</p>")
+        Return Page(file.Name & " ... at uploaded.to", "<p>" & file.Name & " (" & Size(file) & ")</p>" & vbLf &
+            "<form name=""download_form"" method=""post"" action=""http://s30.uploaded.to/dl/" & Issue(file.Name) & "/" & file.Name & """>" &
+            "<input type=""submit"" value=""Free Download"" /></form>" & vbLf &
+            "<script type=""text/javascript"">var secs = " & Countdown & ";</script>")
+    End Function
+End Class
