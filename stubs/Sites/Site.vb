@@ -13,6 +13,16 @@ Public Class Settings
     Public Port As Integer = 8080
     ''' <summary>The code that every captcha image shows and every site expects.</summary>
     Public CaptchaCode As String = "4711"
+    ''' <summary>Where stealth.to's crosshair image shows its mark.</summary>
+    Public Crosshair As New Point(140, 40)
+End Class
+
+''' <summary>A link folder: a text file in the hosted folder, one link a line, with the password in a
+''' first line "Passwort: X" where the folder has one. Its file name is its id and its name.</summary>
+Public Class LinkFolder
+    Public Name As String
+    Public Password As String = ""
+    Public Links As New List(Of String)
 End Class
 
 Public MustInherit Class Site
@@ -35,6 +45,21 @@ Public MustInherit Class Site
         If String.IsNullOrEmpty(id) OrElse id.IndexOfAny(Path.GetInvalidFileNameChars()) >= 0 Then Return Nothing
         Dim file As New FileInfo(Path.Combine(Settings.Folder, id))
         Return If(file.Exists, file, Nothing)
+    End Function
+
+    ''' <summary>The hosted link folder with this id, or Nothing.</summary>
+    Protected Function Folder(ByVal id As String) As LinkFolder
+        Dim file As FileInfo = Hosted(id)
+        If file Is Nothing Then Return Nothing
+        Dim found As New LinkFolder With {.Name = file.Name}
+        For Each line As String In IO.File.ReadAllLines(file.FullName)
+            If line.StartsWith("Passwort: ") AndAlso found.Links.Count = 0 Then
+                found.Password = line.Substring(10).Trim()
+            ElseIf line.Trim() <> "" Then
+                found.Links.Add(line.Trim())
+            End If
+        Next
+        Return found
     End Function
 
     Protected Shared Function Size(ByVal file As FileInfo) As String
