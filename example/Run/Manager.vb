@@ -1,10 +1,11 @@
 ' The example host: does the download manager's part for the plug-ins beside it.
-' Run [--premium USER PASSWORD] LINK
+' Run [--premium USER PASSWORD] [--settings] LINK
 Imports System.ComponentModel
 Imports System.IO
 Imports System.Reflection
 Imports System.Text.RegularExpressions
 Imports System.Threading
+Imports System.Windows.Forms
 
 Public Module Manager
 
@@ -35,8 +36,9 @@ Public Module Manager
             password = rest(2)
             rest.RemoveRange(0, 3)
         End If
+        Dim settings As Boolean = rest.Remove("--settings")
         If rest.Count <> 1 Then
-            Console.WriteLine("Usage: Run [--premium USER PASSWORD] LINK")
+            Console.WriteLine("Usage: Run [--premium USER PASSWORD] [--settings] LINK")
             Return 2
         End If
 
@@ -47,9 +49,14 @@ Public Module Manager
             Return 1
         End If
         Console.WriteLine("Plug-in: " & info.Name)
+        If user IsNot Nothing Then
+            info.Settings("username") = user
+            info.Settings("passwort") = password
+        End If
+        If settings Then Return EditSettings(info)
         Try
             If IsHoster(info) Then
-                Return If(RunHost(info, rest(0), user, password).SavedFile Is Nothing, 1, 0)
+                Return If(RunHost(info, rest(0), user IsNot Nothing).SavedFile Is Nothing, 1, 0)
             End If
             Return If(RunService(info, rest(0)).Links.Count = 0, 1, 0)
         Catch ex As Exception
@@ -104,16 +111,13 @@ Public Module Manager
     End Function
 
     ''' <summary>A file hoster's steps: the name, the online check, the login and the download, saved in the working folder.</summary>
-    Public Function RunHost(ByVal info As Plugin.Plugin, ByVal link As String, Optional ByVal user As String = Nothing, Optional ByVal password As String = Nothing) As HostRun
+    ''' <param name="premium">Whether the download is a premium one, with the account in the plug-in's Settings.</param>
+    Public Function RunHost(ByVal info As Plugin.Plugin, ByVal link As String, Optional ByVal premium As Boolean = False) As HostRun
         Dim host As Plugin.Host = CType(FindPart(info, GetType(Plugin.Host)), Plugin.Host)
         host.Info = info
         Dim dl As New Plugin.Download With {.Cookie = New Net.CookieContainer, .Host = host}
         Dim run As New HostRun With {.Download = dl}
-        If user IsNot Nothing Then
-            info.Settings("username") = user
-            info.Settings("passwort") = password
-            dl.Package.Options.Type = Plugin.Host.Type.Premium
-        End If
+        If premium Then dl.Package.Options.Type = Plugin.Host.Type.Premium
         Try
             Dim copy As String = link
             dl.Url = host.ParseUrl(copy)
@@ -156,6 +160,44 @@ Public Module Manager
             Console.WriteLine("  log: " & entry.Status.ToString() & If(entry.Text = "", "", " - " & entry.Text))
         Next
     End Sub
+
+    ''' <summary>The plug-in's page in the manager's options, inside a window with an OK button that saves it; Nothing where the plug-in has none.</summary>
+    Public Function SettingsWindow(ByVal info As Plugin.Plugin) As Form
+        Dim page As Form = Nothing
+        For Each t As Type In info.GetType().Assembly.GetTypes()
+            If GetType(Plugin.PluginInterface.ISettings).IsAssignableFrom(t) AndAlso Not t.IsAbstract Then page = CType(Activator.CreateInstance(t), Form)
+        Next
+        If page Is Nothing Then Return Nothing
+        CObj(page).info = info
+        page.TopLevel = False
+        page.Visible = True
+        Dim window As New Form With {.Text = info.Name, .ClientSize = New Drawing.Size(page.Width, page.Height + 40), .FormBorderStyle = FormBorderStyle.FixedDialog}
+        Dim ok As New Button With {.Text = "OK", .Location = New Drawing.Point(page.Width - 90, page.Height + 8)}
+        AddHandler ok.Click,
+            Sub(sender As Object, e As EventArgs)
+                CType(page, Plugin.PluginInterface.ISettings).Save()
+                window.DialogResult = DialogResult.OK
+                window.Close()
+            End Sub
+        window.Controls.Add(page)
+        window.Controls.Add(ok)
+        window.AcceptButton = ok
+        Return window
+    End Function
+
+    Private Function EditSettings(ByVal info As Plugin.Plugin) As Integer
+        Dim window As Form = SettingsWindow(info)
+        If window Is Nothing Then
+            Console.WriteLine(info.Name & " has no settings.")
+            Return 1
+        End If
+        ' Shown modeless: a modal window would disable the page, which is a form of its own.
+        Application.Run(window)
+        If window.DialogResult <> DialogResult.OK Then Return 1
+        Console.WriteLine("username: " & info.Settings("username"))
+        Console.WriteLine("passwort: " & info.Settings("passwort"))
+        Return 0
+    End Function
 
     ''' <summary>A link folder's steps: the package name, the folder's ids, and each id made a link on a BackgroundWorker.</summary>
     Public Function RunService(ByVal info As Plugin.Plugin, ByVal link As String) As ServiceRun

@@ -1,6 +1,7 @@
 ' Stand-in for netload.in: http://netload.in/dateiID.htm
 ' A free download goes through the Free_dl link to a captcha page; the right code answers a
-' countdown (0, so that the plug-in's own wait stays at 2 s) and the download link.
+' countdown (0, so that the plug-in's own wait stays at 2 s) and the download link. The premium
+' account logs in at index.php (a cookie); with it, the file's link answers the file itself.
 Public Class NetLoad
     Inherits Site
 
@@ -16,6 +17,14 @@ Public Class NetLoad
     Public Overrides Function Answer(ByVal request As Request) As Response
         If request.Path.StartsWith("get/") Then Return Release(request.Path.Substring(4))
         If request.Path = "share/includes/captcha.php" Then Return CaptchaImage()
+        If request.Path = "index.php" AndAlso request.Form("txtcheck") = "login" Then
+            Dim reply As Response = NetLoadPage("netload.in", "<p>Login fehlgeschlagen.</p>")
+            If IsAccount(request.Form("txtuser"), request.Form("txtpass")) Then
+                reply = NetLoadPage("netload.in - Premium", "<!-- template: control.tpl --><p>Willkommen, " & Settings.User & "</p>").WithCookie("cookie_user", Issue("premium:" & Settings.User))
+            End If
+            reply.ContentType = "text/html"
+            Return reply
+        End If
         If request.Path = "index.php" AndAlso request.Query("id") = "10" Then
             Dim hosted As IO.FileInfo = Me.Hosted(If(request.Form("file_id"), request.Query("file_id")))
             If hosted Is Nothing Then Return NotFoundPage()
@@ -34,6 +43,7 @@ Public Class NetLoad
 
         Dim file As IO.FileInfo = Hosted(request.Path.Substring(5, request.Path.Length - 9))
         If file Is Nothing Then Return NotFoundPage()
+        If Redeem(request.Cookies("cookie_user")) = "premium:" & Settings.User Then Return Response.File(file, "application/octet-string")
         Return NetLoadPage("netload.in - " & file.Name, "<div class=""dl_first_filename"">" & vbLf & "    " & file.Name &
             "<span style=""color: #8d8d8d;"">, " & Size(file) & "</span></div>" & vbLf &
             "<div class=""Free_dl""><a href=""index.php?id=10&amp;file_id=" & file.Name & """>Free download</a></div>")

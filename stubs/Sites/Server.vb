@@ -2,6 +2,7 @@
 ' through the runtime's proxy setting; each request is answered by the site that its host names.
 Imports System.IO
 Imports System.Net
+Imports System.Net.Security
 Imports System.Net.Sockets
 Imports System.Threading
 
@@ -33,6 +34,7 @@ Public Class Server
         sites("ddl-warez.org") = New DdlWarez(settings)
         sites("cryptload.info") = New CryptLoad(settings)
         sites("sceneload.to") = New SceneLoad(settings)
+        Tls.Certificate()
         listener = New TcpListener(IPAddress.Loopback, settings.Port)
         listener.Start()
         Dim accepting As New Thread(AddressOf Accept) With {.IsBackground = True}
@@ -62,11 +64,20 @@ Public Class Server
             Try
                 Dim stream As Stream = client.GetStream()
                 Dim request As Request = Request.Read(stream, "http")
+                If request IsNot Nothing AndAlso request.Method = "CONNECT" Then
+                    Dim established As Byte() = Text.Encoding.ASCII.GetBytes("HTTP/1.1 200 Connection established" & vbCrLf & vbCrLf)
+                    stream.Write(established, 0, established.Length)
+                    Dim tunnel As New SslStream(stream, False)
+                    tunnel.AuthenticateAsServer(Tls.Certificate())
+                    stream = tunnel
+                    request = Request.Read(stream, "https")
+                End If
                 If request Is Nothing Then Return
                 Dim reply As Response = Answer(request)
                 Console.WriteLine(Date.Now.ToString("HH:mm:ss") & " " & request.Method & " " & request.Url.ToString() & " -> " & reply.Status)
                 reply.Write(stream)
             Catch ex As IOException
+            Catch ex As System.Security.Authentication.AuthenticationException
             End Try
         End Using
     End Sub

@@ -15,6 +15,9 @@ Public Class Settings
     Public CaptchaCode As String = "4711"
     ''' <summary>Where stealth.to's crosshair image shows its mark.</summary>
     Public Crosshair As New Point(140, 40)
+    ''' <summary>The premium account that netload.in and uploaded.to accept.</summary>
+    Public User As String = "kunde"
+    Public Password As String = "geheim"
 End Class
 
 ''' <summary>A link folder: a text file in the hosted folder, one link a line, with the password in a
@@ -119,6 +122,10 @@ Public MustInherit Class Site
 
     Protected Function CaptchaImage() As Response
         Return Picture(Settings.CaptchaCode)
+    End Function
+
+    Protected Function IsAccount(ByVal user As String, ByVal password As String) As Boolean
+        Return user = Settings.User AndAlso password = Settings.Password
     End Function
 
     Protected Function CaptchaSolved(ByVal code As String) As Boolean
