@@ -48,8 +48,8 @@ public sealed partial class InPlaceTransform : IInPlaceFilter
         int height = data.Height;
 
         // process the filter
-        BitmapData srcData = data.LockBits(new Rectangle(0, 0, width, height), ImageLockMode.ReadWrite, PixelFormat.Format24bppRgb);
-        // Apply gets the bitmap's own format rather than the format used for locking. The bits
+        BitmapData srcData = data.LockBits(new Rectangle(0, 0, width, height), ImageLockMode.ReadWrite, data.PixelFormat);
+        // Apply gets the bitmap's own format, the one the bits are locked in. The bits
         // stay locked until it returns.
         Apply(srcData, data.PixelFormat);
         data.UnlockBits(srcData);

@@ -26,7 +26,7 @@ public sealed class MaskProcessor
     public MaskProcessor(Bitmap image)
     {
         // Source
-        originalImage = new Bitmap(image.Width, image.Height);
+        originalImage = new Bitmap(image);
 
         AForge.Imaging.Image.FormatImage(ref originalImage);
         // The shared chain's ac is called with 0 and 127, and its result replaces the formatted

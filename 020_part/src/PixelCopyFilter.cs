@@ -83,8 +83,8 @@ public sealed partial class PixelCopyFilter : IFilter, IInPlaceFilter
         int height = data.Height;
 
         // process the filter
-        BitmapData srcData = data.LockBits(new Rectangle(0, 0, width, height), ImageLockMode.ReadWrite, PixelFormat.Format24bppRgb);
-        // Apply receives the bitmap's own format, not the format the bits were locked with.
+        BitmapData srcData = data.LockBits(new Rectangle(0, 0, width, height), ImageLockMode.ReadWrite, data.PixelFormat);
+        // The bits are locked in the bitmap's own format, which Apply receives.
         Apply(srcData, data.PixelFormat);
         data.UnlockBits(srcData);
     }
