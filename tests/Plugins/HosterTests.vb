@@ -49,11 +49,14 @@ Public Class HosterTests
         Assert.Null(run.SavedFile)
     End Sub
 
+    ''' <summary>A wrong code is the site's answer; no code (an empty line) is the plug-in's own.</summary>
     <Theory>
-    <InlineData("http://www.fast-load.net/index.php?pid=film.avi", Plugin.Host.Problems.WrongCaptchaCode)>
-    <InlineData("http://netload.in/dateifilm.avi.htm", Plugin.Host.Problems.SolveCaptcha)>
-    Public Sub AWrongCaptchaCodeGivesNoFile(ByVal link As String, ByVal expected As Plugin.Host.Problems)
-        Dim run As Manager.HostRun = sites.Fetch(link, "wrong" & vbLf)
+    <InlineData("http://www.fast-load.net/index.php?pid=film.avi", "wrong", Plugin.Host.Problems.WrongCaptchaCode)>
+    <InlineData("http://www.fast-load.net/index.php?pid=film.avi", "", Plugin.Host.Problems.WrongCaptchaCode)>
+    <InlineData("http://netload.in/dateifilm.avi.htm", "wrong", Plugin.Host.Problems.SolveCaptcha)>
+    <InlineData("http://netload.in/dateifilm.avi.htm", "", Plugin.Host.Problems.SolveCaptcha)>
+    Public Sub AWrongOrMissingCaptchaCodeGivesNoFile(ByVal link As String, ByVal code As String, ByVal expected As Plugin.Host.Problems)
+        Dim run As Manager.HostRun = sites.Fetch(link, code & vbLf)
         Assert.Equal(expected, run.Result.Problem)
         Assert.Null(run.SavedFile)
     End Sub

@@ -12,9 +12,9 @@ Public Class PremiumTests
         Me.sites = sites
     End Sub
 
-    Private Function Premium(ByVal link As String, ByVal password As String) As Manager.HostRun
+    Private Function Premium(ByVal link As String, ByVal password As String, Optional ByVal user As String = Nothing) As Manager.HostRun
         Dim info As Plugin.Plugin = Manager.FindPlugin(link)
-        info.Settings("username") = sites.Settings.User
+        info.Settings("username") = If(user, sites.Settings.User)
         info.Settings("passwort") = password
         Return Manager.RunHost(info, link, True)
     End Function
@@ -35,6 +35,13 @@ Public Class PremiumTests
         Assert.Null(run.SavedFile)
         Assert.Equal(problem, run.Result.Problem)
         Assert.Equal(lastLog, run.Download.Log.Last().Text)
+    End Sub
+
+    <Fact>
+    Public Sub UploadedWithoutAnAccountDownloadsFree()
+        Dim run As Manager.HostRun = Premium("http://uploaded.to/file/film.avi", "", "")
+        Assert.Equal(Plugin.Host.Type.Free, run.Download.Package.Options.Type)
+        Assert.Equal(sites.Film, File.ReadAllBytes(run.SavedFile))
     End Sub
 
     <Fact>
