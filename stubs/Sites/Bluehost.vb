@@ -9,10 +9,6 @@ Public Class Bluehost
     ''' <summary>The time each session chose the free mirror and was shown the countdown.</summary>
     Private ReadOnly countdownShown As New ConcurrentDictionary(Of String, Date)
 
-    Public Sub New(ByVal settings As Settings)
-        MyBase.New(settings)
-    End Sub
-
     Public Overrides Function Answer(ByVal request As Request) As Response
         If request.Path = "index.php" OrElse request.Path = "" Then
             Return Page("Bluehost.to - Filehosting", "<p>Willkommen bei Bluehost.to</p>")

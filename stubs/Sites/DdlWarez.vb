@@ -5,10 +5,6 @@
 Public Class DdlWarez
     Inherits Site
 
-    Public Sub New(ByVal settings As Settings)
-        MyBase.New(settings)
-    End Sub
-
     Public Overrides Function Answer(ByVal request As Request) As Response
         Select Case request.Path
             Case "index2.php"
@@ -44,10 +40,6 @@ End Class
 ''' <summary>Stand-in for cryptload.info, whose cl-back.jpg is the blank picture behind ddl-warez.org's question.</summary>
 Public Class CryptLoad
     Inherits Site
-
-    Public Sub New(ByVal settings As Settings)
-        MyBase.New(settings)
-    End Sub
 
     Public Overrides Function Answer(ByVal request As Request) As Response
         Return If(request.Path = "cl-back.jpg", Picture(""), NotFound())

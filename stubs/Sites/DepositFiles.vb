@@ -3,10 +3,6 @@
 Public Class DepositFiles
     Inherits Site
 
-    Public Sub New(ByVal settings As Settings)
-        MyBase.New(settings)
-    End Sub
-
     Public Overrides Function Answer(ByVal request As Request) As Response
         Dim path As String = If(request.Path.StartsWith("en/"), request.Path.Substring(3), request.Path)
         If path.StartsWith("files/") Then

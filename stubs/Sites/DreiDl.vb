@@ -4,10 +4,6 @@
 Public Class DreiDl
     Inherits Site
 
-    Public Sub New(ByVal settings As Settings)
-        MyBase.New(settings)
-    End Sub
-
     Public Overrides Function Answer(ByVal request As Request) As Response
         Dim parts As String() = request.Path.TrimEnd("/"c).Split("/"c)
         If request.Path = "images/captcha5.php" Then Return CaptchaImage()

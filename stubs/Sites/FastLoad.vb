@@ -4,10 +4,6 @@ Public Class FastLoad
 
     Private Const Missing As String = "<p>Diese Datei existiert nicht / Beschwerde eingegangen</p>"
 
-    Public Sub New(ByVal settings As Settings)
-        MyBase.New(settings)
-    End Sub
-
     Public Overrides Function Answer(ByVal request As Request) As Response
         Select Case request.Path
             Case "index.php"

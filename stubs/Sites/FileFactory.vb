@@ -3,10 +3,6 @@
 Public Class FileFactory
     Inherits Site
 
-    Public Sub New(ByVal settings As Settings)
-        MyBase.New(settings)
-    End Sub
-
     Public Overrides Function Answer(ByVal request As Request) As Response
         Dim parts As String() = request.Path.TrimEnd("/"c).Split("/"c)
         If parts(0) = "file" AndAlso parts.Length = 2 Then

@@ -4,10 +4,6 @@
 Public Class Hotfile
     Inherits Site
 
-    Public Sub New(ByVal settings As Settings)
-        MyBase.New(settings)
-    End Sub
-
     Public Overrides Function Answer(ByVal request As Request) As Response
         If request.Path.StartsWith("get/") Then Return Release(request.Path.Substring(4))
         If Not request.Path.StartsWith("dl/") Then Return NotFound()

@@ -3,10 +3,6 @@
 Public Class LinkBucks
     Inherits Site
 
-    Public Sub New(ByVal settings As Settings)
-        MyBase.New(settings)
-    End Sub
-
     Public Overrides Function Answer(ByVal request As Request) As Response
         If Not request.Path.StartsWith("link/") Then Return NotFound()
         Dim found As LinkFolder = Folder(request.Path.Substring(5).TrimEnd("/"c))

@@ -5,10 +5,6 @@
 Public Class NetLoad
     Inherits Site
 
-    Public Sub New(ByVal settings As Settings)
-        MyBase.New(settings)
-    End Sub
-
     ''' <summary>A page of the site, with the footer that every page has.</summary>
     Private Shared Function NetLoadPage(ByVal title As String, ByVal body As String) As Response
         Return Page(title, body & vbLf & "<div id=""Footer"">netload.in</div>")

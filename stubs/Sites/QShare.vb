@@ -3,10 +3,6 @@
 Public Class QShare
     Inherits Site
 
-    Public Sub New(ByVal settings As Settings)
-        MyBase.New(settings)
-    End Sub
-
     Public Overrides Function Answer(ByVal request As Request) As Response
         Dim parts As String() = request.Path.Split("/"c)
         If parts(0) = "file" Then Return Release(request.Path.Substring(5))

@@ -3,10 +3,6 @@
 Public Class Relink
     Inherits Site
 
-    Public Sub New(ByVal settings As Settings)
-        MyBase.New(settings)
-    End Sub
-
     Public Overrides Function Answer(ByVal request As Request) As Response
         If request.Path <> "go.php" Then Return NotFound()
         If request.Query("lid") IsNot Nothing Then

@@ -4,10 +4,6 @@
 Public Class SceneLoad
     Inherits Site
 
-    Public Sub New(ByVal settings As Settings)
-        MyBase.New(settings)
-    End Sub
-
     Public Overrides Function Answer(ByVal request As Request) As Response
         If request.Path.StartsWith("gfx/secure/") Then Return If(Redeem(request.Path.Substring(11).Replace(".png", "")) Is Nothing, NotFound(), CaptchaImage())
         Dim parts As String() = request.Path.TrimEnd("/"c).Split("/"c)

@@ -14,31 +14,36 @@ Public Class Server
 
     ''' <summary>Listens on the settings' port (0: a free one, see Port).</summary>
     Public Sub New(ByVal settings As Settings)
-        sites("fast-load.net") = New FastLoad(settings)
-        sites("shragle.com") = New Shragle(settings)
-        sites("bluehost.to") = New Bluehost(settings)
-        sites("depositfiles.com") = New DepositFiles(settings)
-        sites("hotfile.com") = New Hotfile(settings)
-        sites("shareplace.com") = New Shareplace(settings)
-        sites("filefactory.com") = New FileFactory(settings)
-        sites("zshare.net") = New ZShare(settings)
-        sites("yourfiles.biz") = New YourFiles(settings)
-        sites("netload.in") = New NetLoad(settings)
-        sites("qshare.com") = New QShare(settings)
-        sites("uploaded.to") = New Uploaded(settings)
-        sites("3dl.am") = New DreiDl(settings)
-        sites("linkbucks.com") = New LinkBucks(settings)
-        sites("stealth.to") = New Stealth(settings)
-        sites("sprezer.com") = New Sprezer(settings)
-        sites("relink.us") = New Relink(settings)
-        sites("ddl-warez.org") = New DdlWarez(settings)
-        sites("cryptload.info") = New CryptLoad(settings)
-        sites("sceneload.to") = New SceneLoad(settings)
+        Add(settings, "fast-load.net", New FastLoad)
+        Add(settings, "shragle.com", New Shragle)
+        Add(settings, "bluehost.to", New Bluehost)
+        Add(settings, "depositfiles.com", New DepositFiles)
+        Add(settings, "hotfile.com", New Hotfile)
+        Add(settings, "shareplace.com", New Shareplace)
+        Add(settings, "filefactory.com", New FileFactory)
+        Add(settings, "zshare.net", New ZShare)
+        Add(settings, "yourfiles.biz", New YourFiles)
+        Add(settings, "netload.in", New NetLoad)
+        Add(settings, "qshare.com", New QShare)
+        Add(settings, "uploaded.to", New Uploaded)
+        Add(settings, "3dl.am", New DreiDl)
+        Add(settings, "linkbucks.com", New LinkBucks)
+        Add(settings, "stealth.to", New Stealth)
+        Add(settings, "sprezer.com", New Sprezer)
+        Add(settings, "relink.us", New Relink)
+        Add(settings, "ddl-warez.org", New DdlWarez)
+        Add(settings, "cryptload.info", New CryptLoad)
+        Add(settings, "sceneload.to", New SceneLoad)
         Tls.Certificate()
         listener = New TcpListener(IPAddress.Loopback, settings.Port)
         listener.Start()
         Dim accepting As New Thread(AddressOf Accept) With {.IsBackground = True}
         accepting.Start()
+    End Sub
+
+    Private Sub Add(ByVal settings As Settings, ByVal domain As String, ByVal site As Site)
+        site.Settings = settings
+        sites(domain) = site
     End Sub
 
     Public ReadOnly Property Port As Integer

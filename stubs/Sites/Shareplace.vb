@@ -3,10 +3,6 @@
 Public Class Shareplace
     Inherits Site
 
-    Public Sub New(ByVal settings As Settings)
-        MyBase.New(settings)
-    End Sub
-
     Public Overrides Function Answer(ByVal request As Request) As Response
         If request.Path.StartsWith("download/") Then Return Release(request.Path.Substring(9))
         Dim query As String = Uri.UnescapeDataString(request.Url.Query.TrimStart("?"c))

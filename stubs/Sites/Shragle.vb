@@ -2,10 +2,6 @@
 Public Class Shragle
     Inherits Site
 
-    Public Sub New(ByVal settings As Settings)
-        MyBase.New(settings)
-    End Sub
-
     Public Overrides Function Answer(ByVal request As Request) As Response
         If request.Path.StartsWith("files/") Then
             Dim file As IO.FileInfo = Hosted(request.Path.Substring(6).TrimEnd("/"c))

@@ -32,13 +32,10 @@ Public MustInherit Class Site
     ''' <summary>The seconds of each countdown that a site sets.</summary>
     Protected Const Countdown As Integer = 1
 
-    Protected ReadOnly Settings As Settings
+    ''' <summary>The stand-in's settings, which the server hands each site.</summary>
+    Friend Settings As Settings
     Private ReadOnly tokens As New ConcurrentDictionary(Of String, String)
     Private Shared ReadOnly secret As New HMACSHA256()
-
-    Public Sub New(ByVal settings As Settings)
-        Me.Settings = settings
-    End Sub
 
     ''' <summary>The site's answer to one request.</summary>
     Public MustOverride Function Answer(ByVal request As Request) As Response
@@ -110,14 +107,24 @@ Public MustInherit Class Site
         End SyncLock
     End Function
 
-    ''' <summary>A PNG with the text drawn into it.</summary>
-    Protected Shared Function Picture(ByVal text As String, Optional ByVal width As Integer = 120, Optional ByVal height As Integer = 40) As Response
-        Using image As New Bitmap(width, height), g As Graphics = Graphics.FromImage(image), font As New Font(FontFamily.GenericSansSerif, 16), png As New MemoryStream
+    ''' <summary>A white PNG of the given size with what draw paints on it.</summary>
+    Protected Shared Function Png(ByVal width As Integer, ByVal height As Integer, ByVal draw As Action(Of Graphics)) As Response
+        Using image As New Bitmap(width, height), g As Graphics = Graphics.FromImage(image), bytes As New MemoryStream
             g.Clear(Color.White)
-            g.DrawString(text, font, Brushes.Black, 8, 6)
-            image.Save(png, ImageFormat.Png)
-            Return New Response With {.ContentType = "image/png", .Body = png.ToArray()}
+            draw(g)
+            image.Save(bytes, ImageFormat.Png)
+            Return New Response With {.ContentType = "image/png", .Body = bytes.ToArray()}
         End Using
+    End Function
+
+    ''' <summary>A PNG with the text drawn into it.</summary>
+    Protected Shared Function Picture(ByVal text As String) As Response
+        Return Png(120, 40,
+            Sub(g As Graphics)
+                Using font As New Font(FontFamily.GenericSansSerif, 16)
+                    g.DrawString(text, font, Brushes.Black, 8, 6)
+                End Using
+            End Sub)
     End Function
 
     Protected Function CaptchaImage() As Response

@@ -3,10 +3,6 @@
 Public Class Sprezer
     Inherits Site
 
-    Public Sub New(ByVal settings As Settings)
-        MyBase.New(settings)
-    End Sub
-
     Public Overrides Function Answer(ByVal request As Request) As Response
         If request.Path = "get.php" Then
             Dim link As String = Redeem(request.Query("id"))

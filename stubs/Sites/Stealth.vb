@@ -2,15 +2,9 @@
 ' A folder asks for a click on the mark of a crosshair image, then for a text captcha; then it lists
 ' its links, each answered by go=download as "LINK|...".
 Imports System.Drawing
-Imports System.Drawing.Imaging
-Imports System.IO
 
 Public Class Stealth
     Inherits Site
-
-    Public Sub New(ByVal settings As Settings)
-        MyBase.New(settings)
-    End Sub
 
     Public Overrides Function Answer(ByVal request As Request) As Response
         If request.Path = "libs/crosshair.php" Then Return Crosshair()
@@ -49,14 +43,14 @@ Public Class Stealth
 
     ''' <summary>A picture with a cross at the settings' point.</summary>
     Private Function Crosshair() As Response
-        Using image As New Bitmap(200, 100), g As Graphics = Graphics.FromImage(image), pen As New Pen(Color.Red, 2), png As New MemoryStream
-            Dim mark As Point = Settings.Crosshair
-            g.Clear(Color.White)
-            g.DrawLine(pen, mark.X - 6, mark.Y, mark.X + 6, mark.Y)
-            g.DrawLine(pen, mark.X, mark.Y - 6, mark.X, mark.Y + 6)
-            g.DrawEllipse(pen, mark.X - 4, mark.Y - 4, 8, 8)
-            image.Save(png, ImageFormat.Png)
-            Return New Response With {.ContentType = "image/png", .Body = png.ToArray()}
-        End Using
+        Dim mark As Point = Settings.Crosshair
+        Return Png(200, 100,
+            Sub(g As Graphics)
+                Using pen As New Pen(Color.Red, 2)
+                    g.DrawLine(pen, mark.X - 6, mark.Y, mark.X + 6, mark.Y)
+                    g.DrawLine(pen, mark.X, mark.Y - 6, mark.X, mark.Y + 6)
+                    g.DrawEllipse(pen, mark.X - 4, mark.Y - 4, 8, 8)
+                End Using
+            End Sub)
     End Function
 End Class

@@ -11,10 +11,9 @@ Module Tls
 
     Public Function Certificate() As X509Certificate2
         SyncLock guard
-            If made IsNot Nothing AndAlso made.NotAfter > Date.Now.AddHours(1) Then Return made
             Dim folder As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "sites-stand-in")
             Dim pfx As String = Path.Combine(folder, "uploaded.to.pfx")
-            If File.Exists(pfx) Then made = New X509Certificate2(pfx, "")
+            If made Is Nothing AndAlso File.Exists(pfx) Then made = New X509Certificate2(pfx, "")
             If made Is Nothing OrElse made.NotAfter <= Date.Now.AddHours(1) Then
                 Directory.CreateDirectory(folder)
                 Run(folder, "openssl", "req -x509 -newkey rsa:2048 -nodes -subj /CN=uploaded.to -addext subjectAltName=DNS:uploaded.to " &

@@ -5,10 +5,6 @@
 Public Class Uploaded
     Inherits Site
 
-    Public Sub New(ByVal settings As Settings)
-        MyBase.New(settings)
-    End Sub
-
     Public Overrides Function Answer(ByVal request As Request) As Response
         If request.Path.StartsWith("dl/") Then Return Release(request.Path.Substring(3))
         Dim premium As Boolean = Redeem(request.Cookies("auth")) = "premium:" & Settings.User

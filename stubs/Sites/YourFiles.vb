@@ -3,10 +3,6 @@
 Public Class YourFiles
     Inherits Site
 
-    Public Sub New(ByVal settings As Settings)
-        MyBase.New(settings)
-    End Sub
-
     Public Overrides Function Answer(ByVal request As Request) As Response
         If request.Path = "download.php" Then
             Dim hosted As IO.FileInfo = Me.Hosted(request.Query("name"))
