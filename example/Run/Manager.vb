@@ -73,17 +73,13 @@ Public Module Manager
         Dim files As String() = Directory.GetFiles(folder, "*.dll")
         Array.Sort(files, StringComparer.Ordinal)
         For Each file As String In files
-            Dim types As Type()
+            Dim info As Type
             Try
-                types = Assembly.LoadFrom(file).GetTypes()
+                info = PartType(Assembly.LoadFrom(file), GetType(Plugin.Plugin))
             Catch ex As Exception
                 Continue For
             End Try
-            For Each t As Type In types
-                If t.IsSubclassOf(GetType(Plugin.Plugin)) AndAlso Not t.IsAbstract Then
-                    plugins.Add(CType(Activator.CreateInstance(t), Plugin.Plugin))
-                End If
-            Next
+            If info IsNot Nothing Then plugins.Add(CType(Activator.CreateInstance(info), Plugin.Plugin))
         Next
         Return plugins
     End Function
@@ -99,21 +95,26 @@ Public Module Manager
     End Function
 
     Public Function IsHoster(ByVal info As Plugin.Plugin) As Boolean
-        Return FindPart(info, GetType(Plugin.Host)) IsNot Nothing
+        Return PartType(info.GetType().Assembly, GetType(Plugin.Host)) IsNot Nothing
     End Function
 
-    ''' <summary>A new instance of the plug-in's class that derives from baseType, or Nothing.</summary>
-    Private Function FindPart(ByVal info As Plugin.Plugin, ByVal baseType As Type) As Object
-        For Each t As Type In info.GetType().Assembly.GetTypes()
-            If t.IsSubclassOf(baseType) AndAlso Not t.IsAbstract Then Return Activator.CreateInstance(t)
+    ''' <summary>The assembly's class that derives from baseType, or Nothing.</summary>
+    Private Function PartType(ByVal plugin As Assembly, ByVal baseType As Type) As Type
+        For Each t As Type In plugin.GetTypes()
+            If t.IsSubclassOf(baseType) AndAlso Not t.IsAbstract Then Return t
         Next
         Return Nothing
+    End Function
+
+    ''' <summary>A new instance of the plug-in's Host or Service.</summary>
+    Private Function NewPart(Of T)(ByVal info As Plugin.Plugin) As T
+        Return CType(Activator.CreateInstance(PartType(info.GetType().Assembly, GetType(T))), T)
     End Function
 
     ''' <summary>A file hoster's steps: the name, the online check, the login and the download, saved in the working folder.</summary>
     ''' <param name="premium">Whether the download is a premium one, with the account in the plug-in's Settings.</param>
     Public Function RunHost(ByVal info As Plugin.Plugin, ByVal link As String, Optional ByVal premium As Boolean = False) As HostRun
-        Dim host As Plugin.Host = CType(FindPart(info, GetType(Plugin.Host)), Plugin.Host)
+        Dim host As Plugin.Host = NewPart(Of Plugin.Host)(info)
         host.Info = info
         Dim dl As New Plugin.Download With {.Cookie = New Net.CookieContainer, .Host = host}
         Dim run As New HostRun With {.Download = dl}
@@ -201,7 +202,7 @@ Public Module Manager
 
     ''' <summary>A link folder's steps: the package name, the folder's ids, and each id made a link on a BackgroundWorker.</summary>
     Public Function RunService(ByVal info As Plugin.Plugin, ByVal link As String) As ServiceRun
-        Dim service As Plugin.Service = CType(FindPart(info, GetType(Plugin.Service)), Plugin.Service)
+        Dim service As Plugin.Service = NewPart(Of Plugin.Service)(info)
         service.Info = info
         service.Url = link
         Dim run As New ServiceRun

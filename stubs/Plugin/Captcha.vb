@@ -36,11 +36,7 @@ Namespace captcha
 
         ''' <param name="tries">How many times the image is asked for before the captcha fails; at least once.</param>
         Public Function CheckCaptcha(Optional ByVal tries As Integer = 1) As Status
-            Dim image As Global.Plugin.Http.Result = Nothing
-            For attempt As Integer = 1 To Math.Max(tries, 1)
-                image = Global.Plugin.Http.SendMore(url, readHtml:=False, cookie:=cookie)
-                If Not image.Failure Then Exit For
-            Next
+            Dim image As Global.Plugin.Http.Result = Global.Plugin.Http.Retry(tries, Function() Global.Plugin.Http.SendMore(url, readHtml:=False, cookie:=cookie))
             Code = ""
             If image.Failure OrElse Not image.Response.ContentType.StartsWith("image/") Then Return Status.Cancel
 

@@ -61,11 +61,16 @@ Namespace Plugin
 
         ''' <summary>SendMore, asked again while it fails, up to three times in all.</summary>
         Public Shared Function SendMoreTimes(ByVal url As String, Optional ByVal post As String = "", Optional ByVal method As HTTPMethod = HTTPMethod.GET, Optional ByVal contentType As String = "", Optional ByVal referer As String = "", Optional ByVal keepAlive As Boolean = False, Optional ByVal readHtml As Boolean = True, Optional ByVal cookie As CookieContainer = Nothing, Optional ByVal autoRedirect As Boolean = True) As Result
-            Dim res As Result = Nothing
-            For attempt As Integer = 1 To 3
-                res = SendMore(url, post, method, contentType, referer, keepAlive, readHtml, cookie, autoRedirect)
+            Return Retry(3, Function() SendMore(url, post, method, contentType, referer, keepAlive, readHtml, cookie, autoRedirect))
+        End Function
+
+        ''' <summary>The request, made again while it fails, up to the given number of times in all (at least once).</summary>
+        Friend Shared Function Retry(ByVal times As Integer, ByVal request As Func(Of Result)) As Result
+            Dim res As Result = request()
+            For attempt As Integer = 2 To times
                 If Not res.Failure Then Exit For
                 Threading.Thread.Sleep(500)
+                res = request()
             Next
             Return res
         End Function
