@@ -125,6 +125,7 @@ Public Class Host
             If res.Response.ContentType.StartsWith("text/html") Then
                 Dim srhtml As New StreamReader(res.Response.GetResponseStream)
                 res.Html = srhtml.ReadToEnd
+                srhtml.Close()
                 If res.Html.Contains("wrong captcha") Then
                     dl.Log.Add(New LogEntry(Log.Satus.Problem, "Captchacode wrong", Color.IndianRed))
                     TmpResult.Problem = Host.Problems.WrongCaptchaCode

@@ -101,7 +101,7 @@ Public Class Host
             Return result
 
         Catch ex As Exception
-
+            Return result
         End Try
     End Function
 

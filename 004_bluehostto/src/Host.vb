@@ -117,6 +117,7 @@ Imports Plugin
         If res.Response.ContentType.StartsWith("text/html") Then
             Dim reader As StreamReader = New StreamReader(res.Response.GetResponseStream())
             res.Html = reader.ReadToEnd()
+            reader.Close()
             If res.Html.Contains("Ihnen ist nur ein Download zur selben zeit erlaubt") Then
                 dl.Log.Add(New LogEntry(Log.Satus.ErrorMessage, "Problem: Only one download at the same time", System.Drawing.Color.IndianRed))
                 hostResult.Problem = Problems.FreeUserNeedsToWait

@@ -69,7 +69,7 @@ Public Class Host
 
     Public Overrides Function ParseFileName(ByRef url As String) As String
         Dim _Result As New Http.Result
-        url.Replace("depositfiles.com/files", "depositfiles.com/en/files")
+        url = url.Replace("depositfiles.com/files", "depositfiles.com/en/files")
         _Result = Http.SendMore(url)
         ' Any page containing "exist" is treated as a missing file.
         If _Result.Html.Contains("exist") Then Return "The File does not exist."

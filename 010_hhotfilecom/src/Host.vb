@@ -38,7 +38,7 @@ Public Class Host
         Dim values As Specialized.NameValueCollection
         Dim page As New Http.Result
         Dim url As String = ""
-        Dim wait As String = ""
+        Dim wait As String = "0"
         dl.Log.Add(New Plugin.LogEntry(Plugin.Log.Satus.Info))
 
         'first request
@@ -118,6 +118,10 @@ Public Class Host
         page = Http.SendMore(url, Http.Parameter(values), Http.HTTPMethod.POST, "", "", False, True, dl.Cookie, True)
 
         found = Regex.Match(page.Html, "<a href=""([^\""]+)"">Click here to download</a>")
+        If Not found.Success Then
+            r.Problem = Host.Problems.NoServer
+            Return r
+        End If
         url = found.Groups(1).Captures(0).Value
 
         page = Http.SendMore(url, "", Http.HTTPMethod.GET, "", "", False, False, dl.Cookie, True)
@@ -132,6 +136,7 @@ Public Class Host
         If page.Response.ContentType.StartsWith("text/html") Then
             Dim stream As New IO.StreamReader(page.Response.GetResponseStream)
             page.Html = stream.ReadToEnd
+            stream.Close()
             If System.Text.RegularExpressions.Regex.IsMatch(page.Html, ">starthtimer\(\)") Then
                 Dim timerRegex As Regex = New Regex("timerend=d\.getTime\(\)\+(\d+)", RegexOptions.None)
                 Dim matches As MatchCollection = timerRegex.Matches(page.Html)
@@ -188,6 +193,7 @@ Public Class Host
             Dim values As String
 
             Dim page As Http.Result = Http.SendMoreTimes(url, "", Http.HTTPMethod.POST, "", "", False, True, Nothing, True)
+            If Not page.Html.Contains(">Downloading ") Then Return filename
             ' 13 is the length of ">Downloading ". The name runs up to " (".
             values = page.Html.Substring((page.Html.IndexOf(">Downloading ") + 13))
             filename = values.Substring(0, values.IndexOf(" ("))

@@ -36,7 +36,7 @@ Public Class Host
         _http = Plugin.Http.SendMore(dl.Url.DecryptSecureString)
         If _http.Html.Contains("Your requested file is not found") = True Then
             dl.Log.Add(New Plugin.LogEntry(Log.Satus.Parse, "Your requested file is not found", Drawing.Color.IndianRed))
-            r.Problem = Host.Problems.HostNotReacable
+            r.Problem = Host.Problems.FileNotFound
             Return r
         ElseIf _http.Html.Contains("You have got max allowed download sessions") Then
             dl.Log.Add(New Plugin.LogEntry(Log.Satus.Parse, "Downloadlimit reached - Wait 60 minutes", Drawing.Color.IndianRed))

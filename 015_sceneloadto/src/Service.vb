@@ -24,7 +24,7 @@ Public Class Service
         Dim tt, cc, mm, ii As String
 
         ' Each pass reloads the page so the hidden fields and security code are fresh. The loop
-        ' ends only when the reply lacks the wrong-code message.
+        ' ends when the reply lacks the wrong-code message; without a code, parse ends.
         Do
             result = Http.SendMore(Url, "", Http.HTTPMethod.GET, "", Url, False, True, Http.cookie, True)
             ' Each Substring drops everything before its marker, so the markers below must be
@@ -64,9 +64,11 @@ Public Class Service
 
             Select Case cap.CheckCaptcha(0)
                 Case captcha.Captcha.Status.Querying
-
+                    Exit Sub
                 Case captcha.Captcha.Status.NotSupported
-
+                    Exit Sub
+                Case captcha.Captcha.Status.Cancel
+                    Exit Sub
             End Select
 
             post = String.Format("t={0}&c={1}&m={2}&i={3}&code={4}", tt, cc, mm, ii, cap.Code)

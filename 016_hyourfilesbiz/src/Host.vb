@@ -33,12 +33,13 @@ Public Class Host
             ' Only this request sends the download's cookie. The request to the extracted link
             ' sends none.
             resp = Http.SendMore(dl.Url, "", Http.HTTPMethod.GET, "", "", False, False, dl.Cookie, True)
-            If Not resp.Response.ContentType.StartsWith("text/html") OrElse resp.Failure Then
-                .Response = resp.Response : .Problem = Problems.MaxDownload
+            If resp.Failure Then .Problem = Problems.Unknown : Return result
+            If Not resp.Response.ContentType.StartsWith("text/html") Then
+                .Response = resp.Response : .Problem = Problems.MaxDownload : Return result
             End If
             'Redirect
             sr = New StreamReader(resp.Response.GetResponseStream)
-            resp.Html = sr.ReadToEnd()
+            resp.Html = sr.ReadToEnd() : sr.Close()
             ' A page without the redirect script is reported as a missing file, and no second
             ' request is made.
             If Not resp.Html.Contains("document.location=""") Then .Problem = Problems.FileNotFound : Return result

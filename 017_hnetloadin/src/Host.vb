@@ -24,6 +24,7 @@ Imports System.Net
         Dim downloadurl As String = ""
         Dim match As Text.RegularExpressions.Match = Nothing
         Dim param As New Specialized.NameValueCollection
+        Dim captchaPageTries As Integer = 0
 
         ' Zurücksetzen
         result2 = Nothing
@@ -50,7 +51,7 @@ Imports System.Net
                 ' Sende GET-Request
                 result2 = Http.SendMore(dl.Url.DecryptSecureString, "", Http.HTTPMethod.GET, "", "", False, False, dl.Cookie, True)
 
-                If result2.Response.Headers.Get("Content-Type") = "application/octet-string" Then
+                If result2.Response.Headers.Get("Content-Type") = "application/octet-stream" Then
                     fwriter.WriteLine("Downloadstream received")
                     result.Response = result2.Response
                     Return result
@@ -58,11 +59,15 @@ Imports System.Net
                     fwriter.WriteLine("Menuell Download")
                     Dim readstream As New IO.StreamReader(result2.Response.GetResponseStream)
                     result2.Html = readstream.ReadToEnd()
-                    html = result2.Html.Substring(result2.Html.IndexOf("<body>"))
-                    Dim htmlshort As String = html.Substring(0, html.IndexOf("Footer"))
-                    fwriter.WriteLine("HTML ----------------------------------------------------")
-                    fwriter.WriteLine(htmlshort)
-                    fwriter.WriteLine("HTML END ------------------------------------------------")
+                    readstream.Close()
+                    Try
+                        html = result2.Html.Substring(result2.Html.IndexOf("<body>"))
+                        Dim htmlshort As String = html.Substring(0, html.IndexOf("Footer"))
+                        fwriter.WriteLine("HTML ----------------------------------------------------")
+                        fwriter.WriteLine(htmlshort)
+                        fwriter.WriteLine("HTML END ------------------------------------------------")
+                    Catch ex As Exception
+                    End Try
                     If result2.Html.Contains(ERROR_NOTFOUND) Then
                         result.Problem = Host.Problems.FileNotFound
                         dl.Log.Add(New LogEntry(Log.Satus.Other, "File not found", Drawing.Color.IndianRed))
@@ -198,6 +203,7 @@ Imports System.Net
                             ' Anzeigen
                             readstream = New IO.StreamReader(result2.Response.GetResponseStream())
                             result2.Html = readstream.ReadToEnd()
+                            readstream.Close()
                         Catch ex As Exception
                             fwriter.WriteLine("EX: umwandeln")
                             fwriter.WriteLine(ex.ToString)
@@ -373,8 +379,12 @@ LoadAlleDivs:
                     param.Add("captcha_check", captchaSolver.Code)
                     param.Add("start", "")
                     result2 = Http.SendMoreTimes("http://netload.in/index.php?id=10", Http.Parameter(param), Http.HTTPMethod.POST, "", dl.Url.DecryptSecureString, False, True, formSendData, True)
-                Else
+                ElseIf captchaPageTries < 3 Then
+                    captchaPageTries += 1
                     GoTo LoadAlleDivs
+                Else
+                    result.Problem = Host.Problems.Download_failed
+                    Return result
                 End If
 
                 Try
@@ -430,7 +440,7 @@ LoadAlleDivs:
                     dl.Host.DownloadAt = Date.Now.AddMinutes(waittime).Ticks
                     result.Problem = Host.Problems.DownloadLimitReached
                     Return result
-                ElseIf filecontrol = 2000 Then
+                ElseIf filecontrol <= 2000 Then
 
                     ' Use normal Download
 
@@ -476,6 +486,7 @@ LoadAlleDivs:
                     ' Anzeigen
                     Dim readstream As New IO.StreamReader(result2.Response.GetResponseStream())
                     result2.Html = readstream.ReadToEnd()
+                    readstream.Close()
                     Try
                         html = result2.Html.Substring(result2.Html.IndexOf("<body>"))
                         htmlshort = html.Substring(0, html.IndexOf("Footer"))

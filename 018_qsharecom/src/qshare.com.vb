@@ -79,6 +79,7 @@ Public Class Host : Inherits Plugin.Host
             'überprüfung ob html oder echt
             If res.Response.ContentType.StartsWith("text/html") Then 'html datei = Fehler
             r.Problem = Host.Problems.NoLink
+            res.Response.Close()
             Return r
             End If
 
@@ -93,7 +94,10 @@ Public Class Host : Inherits Plugin.Host
             Return r
 
         Catch ex As Exception
-        
+            r.Problem = Host.Problems.Unknown
+            Return r
+        Finally
+            m_objStreamWriter.Close()
         End Try
     End Function
 

@@ -218,6 +218,7 @@ Imports System.Collections.Specialized
                 resr = New StreamReader(result2.Response.GetResponseStream)
 
                 result2.Html = resr.ReadToEnd
+                resr.Close()
 
                 If result2.Html.Contains(ERROR_NOTFOUND_or_ABUSED) Then
                     result.Problem = Host.Problems.Offline
@@ -330,6 +331,7 @@ Imports System.Collections.Specialized
             Try
                 resr = New StreamReader(result2.Response.GetResponseStream)
                 result2.Html = resr.ReadToEnd
+                resr.Close()
             Catch ex As Exception
                 writer.WriteLine("Can not get HTML Code (Streamreader)")
                 result.Problem = Host.Problems.LinkInvalid
@@ -372,6 +374,8 @@ Imports System.Collections.Specialized
                     writer.WriteLine("Error: Wrong Content-Type = text/html")
                     dl.Log.Add(New Plugin.LogEntry(Plugin.Log.Satus.Wait, "Wrong Content-Type", System.Drawing.Color.IndianRed))
                     writer.WriteLine(result2.Html)
+                    result.Problem = Host.Problems.LinkInvalid
+                    Return result
                 Else
                     writer.WriteLine("Downloaderror")
                     dl.Log.Add(New Plugin.LogEntry(Plugin.Log.Satus.Wait, "Downloaderror", System.Drawing.Color.IndianRed))

@@ -1,10 +1,11 @@
 ' Stand-in for depositfiles.com: http://depositfiles.com/files/ID (also /en/files/ID).
 ' The file's page offers a regular download (POST gateway_result=1), whose page holds the download address.
+' Its pages in other languages than English garble umlauts: they declare UTF-8 but send Latin-1.
 Public Class DepositFiles
     Inherits Site
 
     Public Overrides Function Answer(ByVal request As Request) As Response
-        Dim path As String = If(request.Path.StartsWith("en/"), request.Path.Substring(3), request.Path)
+        Dim path As String = Uri.UnescapeDataString(If(request.Path.StartsWith("en/"), request.Path.Substring(3), request.Path))
         If path.StartsWith("files/") Then
             Dim file As IO.FileInfo = Hosted(path.Substring(6).TrimEnd("/"c))
             If file Is Nothing Then Return Page("DepositFiles", "<p>Such file does not exist or it has been removed for infringement of copyrights.</p>")
@@ -17,7 +18,9 @@ Public Class DepositFiles
                 body &= "<form action=""/en/files/" & file.Name & """ method=""post""><input type=""hidden"" name=""gateway_result"" value=""1"" />" &
                     "<input type=""submit"" value=""Regular download"" /></form>"
             End If
-            Return Page("DepositFiles - " & file.Name, body)
+            Dim reply As Response = Page("DepositFiles - " & file.Name, body)
+            If Not request.Path.StartsWith("en/") Then reply.Body = Text.Encoding.GetEncoding("ISO-8859-1").GetBytes(Text.Encoding.UTF8.GetString(reply.Body))
+            Return reply
         End If
         If path.StartsWith("auth-") Then Return Release(path.Substring(5))
         Return NotFound()

@@ -1,7 +1,7 @@
 ' Stand-in for netload.in: http://netload.in/dateiID.htm
 ' A free download goes through the Free_dl link to a captcha page; the right code answers a
-' countdown (0, so that the plug-in's own wait stays at 2 s) and the download link. The premium
-' account logs in at index.php (a cookie); with it, the file's link answers the file itself.
+' countdown (in hundredths of a second) and the download link. The premium account logs in at
+' index.php (a cookie); with it, the file's link answers the file itself.
 Public Class NetLoad
     Inherits Site
 
@@ -32,14 +32,14 @@ Public Class NetLoad
             If Not CaptchaSolved(request.Form("captcha_check")) Then
                 Return NetLoadPage("netload.in", "<p>You may forgot the security code or it might be wrong.</p>")
             End If
-            Return NetLoadPage("netload.in - " & hosted.Name, "<script type=""text/javascript"">countdown(0,'change()');</script>" & vbLf &
+            Return NetLoadPage("netload.in - " & hosted.Name, "<script type=""text/javascript"">countdown(" & Countdown * 100 & ",'change()');</script>" & vbLf &
                 "<a class=""Orange_Link"" href=""http://netload.in/get/" & Issue(hosted.Name) & "/" & hosted.Name & """>Click here for the download</a>")
         End If
         If Not (request.Path.StartsWith("datei") AndAlso request.Path.EndsWith(".htm")) Then Return NotFound()
 
         Dim file As IO.FileInfo = Hosted(request.Path.Substring(5, request.Path.Length - 9))
         If file Is Nothing Then Return NotFoundPage()
-        If Redeem(request.Cookies("cookie_user")) = "premium:" & Settings.User Then Return Response.File(file, "application/octet-string")
+        If Redeem(request.Cookies("cookie_user")) = "premium:" & Settings.User Then Return Response.File(file)
         Return NetLoadPage("netload.in - " & file.Name, "<div class=""dl_first_filename"">" & vbLf & "    " & file.Name &
             "<span style=""color: #8d8d8d;"">, " & Size(file) & "</span></div>" & vbLf &
             "<div class=""Free_dl""><a href=""index.php?id=10&amp;file_id=" & file.Name & """>Free download</a></div>")

@@ -33,8 +33,11 @@ Public Class FolderTests
     <Theory>
     <InlineData("http://linkbucks.com/link/Unbekannt/", "", "http://File not found")>
     <InlineData("http://3dl.am/download/Urlaub/", "", "")>
+    <InlineData("http://www.sceneload.to/download/Urlaub/", "", "")>
     Public Sub AFolderThatCantBeReadGivesNoLinks(ByVal link As String, ByVal input As String, ByVal expected As String)
-        Assert.Equal(expected, String.Join(" ", sites.List(link, input).Links))
+        Dim run As Task(Of Manager.ServiceRun) = Task.Run(Function() sites.List(link, input))
+        Assert.True(run.Wait(TimeSpan.FromSeconds(60)), "The plug-in still runs after a minute.")
+        Assert.Equal(expected, String.Join(" ", run.Result.Links))
     End Sub
 
 End Class

@@ -24,9 +24,19 @@ Public Class HosterTests
     <InlineData("http://qshare.com/get/film.avi/film.avi.html")>
     <InlineData("http://uploaded.to/file/film.avi")>
     Public Sub TheLinkGivesTheHostedFile(ByVal link As String)
+        Dim started As Date = Date.Now
         Dim run As Manager.HostRun = sites.Fetch(link, SitesFixture.CaptchaCode & vbLf)
         Assert.Equal("film.avi", run.FileName)
         Assert.Equal(sites.Film, File.ReadAllBytes(run.SavedFile))
+        ' The sites' countdowns are a second; the longest wait, shareplace.com's own, is 21 s.
+        Assert.InRange((Date.Now - started).TotalSeconds, 0, 60)
+    End Sub
+
+    ''' <summary>depositfiles.com's pages in other languages than English garble umlauts.</summary>
+    <Fact>
+    Public Sub DepositfilesReadsTheNameFromTheEnglishPage()
+        File.WriteAllBytes(Path.Combine(sites.Settings.Folder, "Übung.avi"), sites.Film)
+        Assert.Equal("Übung.avi", sites.Fetch("http://depositfiles.com/files/Übung.avi").FileName)
     End Sub
 
     ''' <summary>"Offline" where CheckOnline tells it, else the Problem that GetReponse returns.</summary>
@@ -36,7 +46,7 @@ Public Class HosterTests
     <InlineData("http://bluehost.to/file/gone.avi", "Offline")>
     <InlineData("http://depositfiles.com/files/gone.avi", "Offline")>
     <InlineData("http://hotfile.com/dl/gone.avi/", "NoServer")>
-    <InlineData("http://www.shareplace.com/?gone.avi/gone.avi.html", "HostNotReacable")>
+    <InlineData("http://www.shareplace.com/?gone.avi/gone.avi.html", "FileNotFound")>
     <InlineData("http://www.filefactory.com/file/gone.avi/", "Offline")>
     <InlineData("http://www.zshare.net/download/gone.avi/", "Offline")>
     <InlineData("http://yourfiles.biz/?d=gone.avi", "Offline")>
