@@ -30,29 +30,29 @@ public sealed partial class InPlaceTransform : IInPlaceFilter
     }
 
     // Process image
-    public void ApplyInPlace(Bitmap data)
+    public void ApplyInPlace(Bitmap image)
     {
         // The target must match the template's pixel format, or it throws before locking.
-        if (data.PixelFormat != template.PixelFormat)
+        if (image.PixelFormat != template.PixelFormat)
         {
             throw new ArgumentException();
         }
 
         // Only 8bpp indexed and 24bpp RGB pass this point. Anything else throws.
-        if ((data.PixelFormat != PixelFormat.Format8bppIndexed) && (data.PixelFormat != PixelFormat.Format24bppRgb))
+        if ((image.PixelFormat != PixelFormat.Format8bppIndexed) && (image.PixelFormat != PixelFormat.Format24bppRgb))
         {
             throw new ArgumentException();
         }
 
-        int width = data.Width;
-        int height = data.Height;
+        int width = image.Width;
+        int height = image.Height;
 
         // process the filter
-        BitmapData srcData = data.LockBits(new Rectangle(0, 0, width, height), ImageLockMode.ReadWrite, data.PixelFormat);
+        BitmapData srcData = image.LockBits(new Rectangle(0, 0, width, height), ImageLockMode.ReadWrite, image.PixelFormat);
         // Apply gets the bitmap's own format, the one the bits are locked in. The bits
         // stay locked until it returns.
-        Apply(srcData, data.PixelFormat);
-        data.UnlockBits(srcData);
+        Apply(srcData, image.PixelFormat);
+        image.UnlockBits(srcData);
     }
 
     #endregion

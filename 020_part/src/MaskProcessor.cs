@@ -15,7 +15,7 @@ public sealed class MaskProcessor
     private static Intersect intersect = new Intersect();
     private static Subtract subtract = new Subtract();
     private static Crop crop = new Crop();
-    private static FilterChain sp = new FilterChain();
+    private static FilterChain filterChain = new FilterChain();
 
     #endregion
 
@@ -31,7 +31,7 @@ public sealed class MaskProcessor
         AForge.Imaging.Image.FormatImage(ref originalImage);
         // The shared chain's ac is called with 0 and 127, and its result replaces the formatted
         // bitmap.
-        originalImage = sp.ac(originalImage, 0, 127);
+        originalImage = filterChain.ac(originalImage, 0, 127);
     }
 
     #endregion

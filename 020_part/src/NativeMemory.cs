@@ -16,7 +16,7 @@ internal sealed class NativeMemory
     public static extern unsafe byte* Memcpy(byte* dest, byte* src, int count);
 
     [DllImport("ntdll.dll", EntryPoint = "memset")]
-    public static extern IntPtr memset(IntPtr dest, int c, int byteCount);
+    public static extern IntPtr Memset(IntPtr dest, int c, int byteCount);
 
     #endregion
 }
