@@ -97,7 +97,7 @@ Imports Plugin
         ' thread for the whole time.
         dl.Status.WaitTo = DateTime.Now.AddSeconds(Double.Parse(waittime))
 
-        dl.Log.Add(New LogEntry(Log.Satus.ErrorMessage, "Wait " & waittime.ToString & " seconds"))
+        dl.Log.Add(New LogEntry(Log.Satus.ErrorMessage, "Wait " & waittime & " seconds"))
         Thread.Sleep(waittime * 1000)
 
         Dim pc As New Collections.Specialized.NameValueCollection

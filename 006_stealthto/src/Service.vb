@@ -72,7 +72,7 @@ Public Class Service
             Dim Links As String
             Dim counter = 0
             Do
-                counter = CInt(html.IndexOf("onmouseout=null; $('link"))
+                counter = html.IndexOf("onmouseout=null; $('link")
                 If counter = -1 Then Exit Do
                 ' Cutting past the match lets the next search find the following link; each link
                 ' is the text between download(' and the next quote.

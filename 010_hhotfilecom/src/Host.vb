@@ -107,7 +107,7 @@ Public Class Host
         dl.Status.Start = DateTime.Now
         ' WaitTo shows only the site's own seconds, not the extra five slept below.
         dl.Status.WaitTo = DateTime.Now.AddSeconds(Double.Parse(wait))
-        dl.Log.Add(New LogEntry(Log.Satus.Queue, "Wait " & wait.ToString & " seconds"))
+        dl.Log.Add(New LogEntry(Log.Satus.Queue, "Wait " & wait & " seconds"))
 
 
         ' The wait field is in seconds, with five more added as a margin. For example, "30" sleeps

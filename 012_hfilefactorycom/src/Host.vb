@@ -132,7 +132,7 @@ Public Class Host
 
             dl.Status.Start = System.DateTime.Now
             dl.Status.WaitTo = System.DateTime.Now.AddSeconds(Double.Parse(wait))
-            dl.Log.Add(New Plugin.LogEntry(Plugin.Log.Satus.Failed, "Wait " & wait.ToString & " seconds"))
+            dl.Log.Add(New Plugin.LogEntry(Plugin.Log.Satus.Failed, "Wait " & wait & " seconds"))
 
             ' This blocks the calling thread. A wait of "30" sleeps (30 + 2) * 1000 = 32000
             ' ms.
@@ -211,7 +211,7 @@ Public Class Host
         ' Any exception returns whatever name was read so far, possibly "".
         Try
             Dim res As Plugin.Http.Result
-            Dim html As Object
+            Dim html As String
             res = Plugin.Http.SendMoreTimes(url)
             html = res.Html.Substring(res.Html.IndexOf("<h1>") + 4)
             fileName = html.Substring(0, html.IndexOf("</"))

@@ -101,7 +101,7 @@
             If _http.Html.IndexOf("Listening to") > 0 Then
 
                 ' Thirteen is the length of "Listening to ", including the trailing space.
-                Dim _html As Object = _http.Html.Substring(_http.Html.IndexOf("Listening to ") + 13)
+                Dim _html As String = _http.Html.Substring(_http.Html.IndexOf("Listening to ") + 13)
                 _FileName = (_html.Substring(0, _html.IndexOf("</")))
                 online_check = True
 

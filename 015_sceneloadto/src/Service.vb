@@ -10,9 +10,9 @@ Public Class Service
     ''' The argument string is passed back unchanged as the result.
     ''' </summary>
     Public Overrides Sub ermittle_thread(ByVal sender As Object, ByVal e As DoWorkEventArgs)
-        Dim stream As [String] = CType(e.Argument, [String])
+        Dim link As String = CStr(e.Argument)
 
-        e.Result = stream
+        e.Result = link
     End Sub
 
     Public Overrides Sub parse()

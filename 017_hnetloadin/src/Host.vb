@@ -163,7 +163,7 @@ Imports System.Net
                     result.Problem = Host.Problems.FileNotFound
                     Return result
                 Else
-                    fwriter.WriteLine("Link: " & link.ToString)
+                    fwriter.WriteLine("Link: " & link)
                     fwriter.Flush()
                     dl.Log.Add(New LogEntry(Log.Satus.Other, "Wait 12 seconds"))
                     fwriter.WriteLine("Wait 12 seconds")
@@ -174,7 +174,7 @@ Imports System.Net
 
                 ' GET Link
                 Try
-                    link = String.Format("http://netload.in/{0}", link.ToString)
+                    link = String.Format("http://netload.in/{0}", link)
                     ' Sende GET-Request
                     result2 = Http.SendMoreTimes(link, "", Http.HTTPMethod.GET, "", dl.Url.DecryptSecureString, False, False, formSendData, True)
                 Catch ex As Exception

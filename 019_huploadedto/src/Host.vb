@@ -71,8 +71,8 @@ Imports System.Collections.Specialized
 
                 Try
 
-                    rescues = "http://" & dl.Url.DecryptSecureString.ToString
-                    writer.WriteLine("Wrong URI-Format: " & dl.Url.DecryptSecureString.ToString)
+                    rescues = "http://" & dl.Url.DecryptSecureString
+                    writer.WriteLine("Wrong URI-Format: " & dl.Url.DecryptSecureString)
                     writer.Flush()
                 Catch ex As Exception
                     result.Problem = Host.Problems.NoDownload
@@ -134,7 +134,7 @@ Imports System.Collections.Specialized
                     waittime = result2.Html.Substring(0, result2.Html.IndexOf(" m"))
                     ' Double.Parse uses the current culture. A non-numeric cut throws; the catch
                     ' below logs it and the code goes on to link parsing.
-                    dl.Host.DownloadAt = CType(Date.Now.AddMinutes(Double.Parse(waittime)).Ticks, Long)
+                    dl.Host.DownloadAt = Date.Now.AddMinutes(Double.Parse(waittime)).Ticks
 
                     dl.Log.Add(New Plugin.LogEntry(Plugin.Log.Satus.Wait, String.Format("Free-Trafficlimit reached - Wait {0} min", waittime), System.Drawing.Color.IndianRed))
                     writer.WriteLine(String.Format(">>> Free-Trafficlimit reached - Wait {0} min <<<", waittime))
@@ -149,7 +149,7 @@ Imports System.Collections.Specialized
                 ElseIf result2.Html.Contains(ERROR_ALREADY) Then 'Thank for using uploaded.to. You'r already downloading something. Get premium for faster downloads and unlimited downloadsize!
                     ' Another free download is already running, so retry in 30 seconds.
                     ' MaxFreeDownloads allows one at a time.
-                    dl.Host.DownloadAt = CType(Date.Now.AddSeconds(30).Ticks, Long)
+                    dl.Host.DownloadAt = Date.Now.AddSeconds(30).Ticks
                     dl.Log.Add(New Plugin.LogEntry(Plugin.Log.Satus.Wait, "You are already downloading a file!", System.Drawing.Color.IndianRed))
                     writer.WriteLine(">>> You are already downloading a file! <<<")
                     writer.Flush()
@@ -239,7 +239,7 @@ Imports System.Collections.Specialized
                     result2.Html = result2.Html.Substring(result2.Html.IndexOf("(Or wait ") + 9)
 
                     waittime = result2.Html.Substring(0, result2.Html.IndexOf(" m"))
-                    dl.Host.DownloadAt = CType(Date.Now.AddMinutes(Double.Parse(waittime)).Ticks, Long)
+                    dl.Host.DownloadAt = Date.Now.AddMinutes(Double.Parse(waittime)).Ticks
 
                     dl.Log.Add(New Plugin.LogEntry(Plugin.Log.Satus.Wait, String.Format("Free-Trafficlimit reached - Wait {0} min", waittime), System.Drawing.Color.IndianRed))
                     writer.WriteLine(String.Format(">>> Free-Trafficlimit reached - Wait {0} min <<<", waittime))
@@ -252,7 +252,7 @@ Imports System.Collections.Specialized
 
 
                 ElseIf result2.Html.Contains(ERROR_ALREADY) Then 'Thank for using uploaded.to. You'r already downloading something. Get premium for faster downloads and unlimited downloadsize!
-                    dl.Host.DownloadAt = CType(Date.Now.AddSeconds(30).Ticks, Long)
+                    dl.Host.DownloadAt = Date.Now.AddSeconds(30).Ticks
                     dl.Log.Add(New Plugin.LogEntry(Plugin.Log.Satus.Wait, "You are already downloading a file!", System.Drawing.Color.IndianRed))
                     writer.WriteLine(">>> You are already downloading a file! <<<")
                     writer.Flush()
@@ -296,8 +296,8 @@ Imports System.Collections.Specialized
 
                 Try
 
-                    rescues = "http://" & dl.Url.DecryptSecureString.ToString
-                    writer.WriteLine("Wrong URI-Format: " & dl.Url.DecryptSecureString.ToString)
+                    rescues = "http://" & dl.Url.DecryptSecureString
+                    writer.WriteLine("Wrong URI-Format: " & dl.Url.DecryptSecureString)
                     writer.Flush()
                 Catch ex As Exception
                     result.Problem = Host.Problems.NoDownload
