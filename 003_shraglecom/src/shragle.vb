@@ -40,7 +40,7 @@ Public Class Host
         Dim result As New Host.Result
         result.Problem = Host.Problems.Unknown
         Try
-            Dim h As New Http.Result
+            Dim h As Http.Result
 
             dl.Log.Add(New LogEntry(Log.Satus.Connect))
 

@@ -36,14 +36,11 @@ Imports Plugin
         Dim hostResult As Result
         hostResult.Problem = Problems.NoProblem
 
-        Dim urlencoded, access_encoded, phpsession_encoded, strDecode, debug_uri, webseite, downloadlink As String
+        Dim urlencoded, access_encoded, phpsession_encoded, strDecode As String
         urlencoded = ""
         access_encoded = ""
         phpsession_encoded = ""
         strDecode = ""
-        debug_uri = ""
-        webseite = ""
-        downloadlink = ""
         Dim matched As Match
         Dim res As Http.Result
         dl.Log.Add(New LogEntry(Log.Satus.WaitingPage))

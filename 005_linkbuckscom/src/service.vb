@@ -10,7 +10,6 @@ Public Class Service
     End Sub
 
     Public Overrides Sub parse()
-        Dim i As Integer = 0
         Dim link As String
 
         Dim result As Plugin.Http.Result

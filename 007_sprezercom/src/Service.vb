@@ -23,14 +23,12 @@ Public Class Service
 
         Dim Result_1, Result_2 As Http.Result
         Dim key As String = ""
-        Dim res As String = ""
 
         Dim fileId As String
 
         ' URL
 
         Result_1 = Http.SendMore(Url, "", Http.HTTPMethod.GET, "", Url, False, True, Http.cookie, True)
-        Result_2 = Nothing
 
         ' On this marker text nothing is added to Id.
         If Result_1.Html.Contains("Datei gelöscht oder falscher Link") Then
@@ -53,7 +51,6 @@ Public Class Service
             Result_2 = Http.SendMore("http://www.sprezer.com/" & fileId, "", Http.HTTPMethod.GET, "", Url, False, True, Http.cookie, True)
 
             ' Key
-            res = Result_1.Html
             key = Result_2.Html.Substring(Result_2.Html.IndexOf("src=" & Chr(34)) + 5)
             key = key.Substring(0, key.IndexOf(";" & Chr(34)))
             ' Entities such as &#x68;&#x74 become the hex digits 6874 before being passed to

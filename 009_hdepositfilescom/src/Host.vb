@@ -18,7 +18,7 @@ Public Class Host
 
     Public Overrides Function GetReponse(ByVal dl As Download) As Plugin.Host.Result
         Dim Response As New Plugin.Host.Result()
-        Dim Result As New Http.Result
+        Dim Result As Http.Result
         Response.Problem = Host.Problems.DownloadNotAvailible
         dl.Log.Add(New LogEntry(Log.Satus.Extended))
 
@@ -68,7 +68,7 @@ Public Class Host
     End Function
 
     Public Overrides Function ParseFileName(ByRef url As String) As String
-        Dim _Result As New Http.Result
+        Dim _Result As Http.Result
         url = url.Replace("depositfiles.com/files", "depositfiles.com/en/files")
         _Result = Http.SendMore(url)
         ' Any page containing "exist" is treated as a missing file.
@@ -78,7 +78,7 @@ Public Class Host
     End Function
 
     Public Overrides Function CheckOnline(ByVal dl As Download) As Boolean
-        Dim _Result As New Http.Result
+        Dim _Result As Http.Result
         _Result = Http.SendMore(dl.Url)
         Return Not _Result.Html.Contains("exist")
     End Function

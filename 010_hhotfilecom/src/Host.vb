@@ -36,7 +36,7 @@ Public Class Host
 
         Dim found As Match
         Dim values As Specialized.NameValueCollection
-        Dim page As New Http.Result
+        Dim page As Http.Result
         Dim url As String = ""
         Dim wait As String = "0"
         dl.Log.Add(New Plugin.LogEntry(Plugin.Log.Satus.Info))

@@ -30,7 +30,7 @@ Public Class Host
     Public Overrides Function GetReponse(ByVal dl As Plugin.Download) As Plugin.Host.Result
         Dim r As New Plugin.Host.Result
         r.Problem = Host.Problems.Unknown
-        Dim _http As New Plugin.Http.Result
+        Dim _http As Plugin.Http.Result
         dl.Log.Add(New Plugin.LogEntry(Log.Satus.Init))
 
         _http = Plugin.Http.SendMore(dl.Url.DecryptSecureString)

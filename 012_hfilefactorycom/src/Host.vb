@@ -54,18 +54,15 @@ Public Class Host
         Dim ret As New Plugin.Host.Result
 
         Dim link As String
-        Dim res As New Plugin.Http.Result
+        Dim res As Plugin.Http.Result
 
         Dim wait As String = ""
-        Dim current As Integer = 0
 
-        res = New Plugin.Http.Result
         ret.Problem = Problems.None
 
         dl.Log.Add(New Plugin.LogEntry(Log.Satus.Information))
         res = Plugin.Http.SendMore(dl.Url, "", , , , , True, dl.Cookie, True)
         Dim chk As Match
-        Dim html As String = ""
 
         ' An unusable first page ends the method as WrongUrl before any message checks.
         If (res.Response.ContentType.StartsWith("text/html") = False OrElse res.Failure = True OrElse res.Response.StatusCode = Net.HttpStatusCode.NotFound) Then

@@ -33,7 +33,7 @@
         _result.Problem = Plugin.Host.Problems.Unknown
 
         Dim _download_url As String = ""
-        Dim _http As New Plugin.Http.Result
+        Dim _http As Plugin.Http.Result
 
         dl.Log.Add(New Plugin.LogEntry(Plugin.Log.Satus.SendingRequest))
 

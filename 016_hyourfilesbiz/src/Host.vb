@@ -22,7 +22,7 @@ Public Class Host
     Public Overrides Function GetReponse(ByVal dl As Plugin.Download) As Plugin.Host.Result
         Dim result As New Plugin.Host.Result
         Dim resp As Http.Result = Nothing
-        Dim sr As StreamReader : Dim c As Integer = 0
+        Dim sr As StreamReader
 
         With result
             .Problem = Problems.MaxDownload

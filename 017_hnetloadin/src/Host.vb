@@ -563,7 +563,7 @@ LoadAlleDivs:
                 ' NameValueCollection
                 ' Schlüssel > Name | Value > Wert
                 Dim post As New Specialized.NameValueCollection
-                Dim html As New Http.Result
+                Dim html As Http.Result
 
                 ' Zurücksetzen
                 dl.Cookie = New Net.CookieContainer

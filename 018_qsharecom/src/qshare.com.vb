@@ -40,7 +40,7 @@ Public Class Host : Inherits Plugin.Host
         Dim r As New Plugin.Host.Result
         Try
 
-            Dim res As New Plugin.Http.Result
+            Dim res As Plugin.Http.Result
 			r.Problem = Host.Problems.None
             dl.Log.Add(New LogEntry(Log.Satus.Info))    'Information eintragen
             'Erster Klick auf "FREE"

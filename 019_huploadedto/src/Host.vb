@@ -39,7 +39,7 @@ Imports System.Collections.Specialized
 
 
         Dim result As New Plugin.Host.Result
-        Dim result2 As New Plugin.Http.Result
+        Dim result2 As Plugin.Http.Result
         result.Problem = Host.Problems.UnknownError
         Dim resr As IO.StreamReader = Nothing
 
