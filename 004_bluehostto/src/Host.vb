@@ -36,11 +36,11 @@ Imports Plugin
         Dim hostResult As Result
         hostResult.Problem = Problems.NoProblem
 
-        Dim urlencoded, access_encoded, phpsession_encoded, strDecode As String
-        urlencoded = ""
-        access_encoded = ""
-        phpsession_encoded = ""
-        strDecode = ""
+        Dim bluehostVers2dl, access, phpSessionId, downloadV2Hash As String
+        bluehostVers2dl = ""
+        access = ""
+        phpSessionId = ""
+        downloadV2Hash = ""
         Dim matched As Match
         Dim res As Http.Result
         dl.Log.Add(New LogEntry(Log.Satus.WaitingPage))
@@ -82,13 +82,13 @@ Imports Plugin
         ' 24 here, 14 + 9 = 23, 9 + 9 = 18, 6 + 9 = 15. Each value ends at '" /'. Every cut trims
         ' the page further, so the four fields must appear in this order.
         res.Html = res.Html.Substring(res.Html.IndexOf("BluehostVers2dl") + 24)
-        urlencoded = res.Html.Substring(0, res.Html.IndexOf(""" /"))
+        bluehostVers2dl = res.Html.Substring(0, res.Html.IndexOf(""" /"))
         res.Html = res.Html.Substring(res.Html.IndexOf("DownloadV2Hash") + 23)
-        strDecode = res.Html.Substring(0, res.Html.IndexOf(""" /"))
+        downloadV2Hash = res.Html.Substring(0, res.Html.IndexOf(""" /"))
         res.Html = res.Html.Substring(res.Html.IndexOf("PHPSESSID") + 18)
-        phpsession_encoded = res.Html.Substring(0, res.Html.IndexOf(""" /"))
+        phpSessionId = res.Html.Substring(0, res.Html.IndexOf(""" /"))
         res.Html = res.Html.Substring(res.Html.IndexOf("access") + 15)
-        access_encoded = res.Html.Substring(0, res.Html.IndexOf(""" /"))
+        access = res.Html.Substring(0, res.Html.IndexOf(""" /"))
         dl.Status.Start = DateTime.Now
         ' WaitTo only shows the countdown. The actual wait is the sleep below, which blocks this
         ' thread for the whole time.
@@ -98,10 +98,10 @@ Imports Plugin
         Thread.Sleep(waittime * 1000)
 
         Dim pc As New Collections.Specialized.NameValueCollection
-        pc.Add("BluehostVers2dl", urlencoded)
-        pc.Add("DownloadV2Hash", strDecode)
-        pc.Add("PHPSESSID", phpsession_encoded)
-        pc.Add("access", access_encoded)
+        pc.Add("BluehostVers2dl", bluehostVers2dl)
+        pc.Add("DownloadV2Hash", downloadV2Hash)
+        pc.Add("PHPSESSID", phpSessionId)
+        pc.Add("access", access)
         res = Http.SendMoreTimes(dl.Url.DecryptSecureString(), Http.Parameter(pc), Http.HTTPMethod.POST, "", dl.Url.DecryptSecureString(), False, False, dl.Cookie, True)
 
         If res.Failure Then

@@ -134,9 +134,9 @@ Public Class Host
         ' An HTML reply means no file came back. The page is read again to tell a limit or busy
         ' slot from any other error.
         If page.Response.ContentType.StartsWith("text/html") Then
-            Dim stream As New IO.StreamReader(page.Response.GetResponseStream)
-            page.Html = stream.ReadToEnd
-            stream.Close()
+            Dim reader As New IO.StreamReader(page.Response.GetResponseStream)
+            page.Html = reader.ReadToEnd
+            reader.Close()
             If System.Text.RegularExpressions.Regex.IsMatch(page.Html, ">starthtimer\(\)") Then
                 Dim timerRegex As Regex = New Regex("timerend=d\.getTime\(\)\+(\d+)", RegexOptions.None)
                 Dim matches As MatchCollection = timerRegex.Matches(page.Html)

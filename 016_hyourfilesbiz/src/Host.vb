@@ -29,7 +29,7 @@ Public Class Host
 
             dl.Log.Add(New LogEntry(Log.Satus.Start))
             'GET
-            Dim img As String
+            Dim link As String
             ' Only this request sends the download's cookie. The request to the extracted link
             ' sends none.
             resp = Http.SendMore(dl.Url, "", Http.HTTPMethod.GET, "", "", False, False, dl.Cookie, True)
@@ -46,10 +46,10 @@ Public Class Host
 
             ' 19 is the length of document.location=" so the cut starts just after the opening
             ' quote, and the next line keeps everything up to the closing quote.
-            img = resp.Html.Substring(resp.Html.IndexOf("document.location=""") + 19)
-            img = img.Substring(0, img.IndexOf(""""))
+            link = resp.Html.Substring(resp.Html.IndexOf("document.location=""") + 19)
+            link = link.Substring(0, link.IndexOf(""""))
             'Dl link
-            resp = Http.SendMore(img, "", Http.HTTPMethod.GET, "", "", False, False, Nothing, True)
+            resp = Http.SendMore(link, "", Http.HTTPMethod.GET, "", "", False, False, Nothing, True)
             If resp.Failure Then .Problem = Problems.Unknown : Return result
         End With
         ' The caller gets the response from the extracted link, not from the redirect page.

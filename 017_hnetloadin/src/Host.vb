@@ -18,7 +18,7 @@ Imports System.Net
         Dim html As String = ""
         Dim result As New Plugin.Host.Result
         Dim result2 As Http.Result = Nothing
-        Dim formSendData As New Net.CookieContainer
+        Dim cookies As New Net.CookieContainer
         Dim filecontrol As Integer = 0
         Dim link As String = ""
         Dim downloadurl As String = ""
@@ -125,10 +125,10 @@ Imports System.Net
             '_____________[Freeload]_____________'
             dl.Log.Add(New LogEntry(Log.Satus.Other, "Freeload"))
             fwriter.WriteLine("Freeload")
-            formSendData = New Net.CookieContainer
+            cookies = New Net.CookieContainer
 
             ' Sende GET-Request
-            result2 = Http.SendMore(dl.Url.DecryptSecureString, "", Http.HTTPMethod.GET, "", "", False, True, formSendData, True)
+            result2 = Http.SendMore(dl.Url.DecryptSecureString, "", Http.HTTPMethod.GET, "", "", False, True, cookies, True)
 
             filecontrol = 0
             Dim htmlshort As String = ""
@@ -176,7 +176,7 @@ Imports System.Net
                 Try
                     link = String.Format("http://netload.in/{0}", link)
                     ' Sende GET-Request
-                    result2 = Http.SendMoreTimes(link, "", Http.HTTPMethod.GET, "", dl.Url.DecryptSecureString, False, False, formSendData, True)
+                    result2 = Http.SendMoreTimes(link, "", Http.HTTPMethod.GET, "", dl.Url.DecryptSecureString, False, False, cookies, True)
                 Catch ex As Exception
                     MessageBox.Show(ex.ToString)
                 End Try
@@ -333,7 +333,7 @@ LoadAlleDivs:
 
                 ' Sende GET-Request
                 link = String.Format("http://netload.in/{0}", link)
-                result2 = Http.SendMore(link, "", Http.HTTPMethod.GET, "", dl.Url.DecryptSecureString, False, True, formSendData, True)
+                result2 = Http.SendMore(link, "", Http.HTTPMethod.GET, "", dl.Url.DecryptSecureString, False, True, cookies, True)
 
                 ' Captcha
                 filecontrol = result2.Html.IndexOf("dlownload_load_goto.gif")
@@ -354,7 +354,7 @@ LoadAlleDivs:
                     dl.Log.Add(New LogEntry(Log.Satus.Captcha))
 
                     ' Captcha Recon
-                    Dim captchaSolver As New captcha.Captcha(String.Format("http://netload.in/share/includes/captcha.php?t={0}", captchalink), Me.Info, formSendData)
+                    Dim captchaSolver As New captcha.Captcha(String.Format("http://netload.in/share/includes/captcha.php?t={0}", captchalink), Me.Info, cookies)
                     If captchaSolver.CheckCaptcha(0) = captcha.Captcha.Status.NoCodeFoundTryAgain Then
                         dl.Log.Add(New LogEntry(Log.Satus.Failed, "No captchacode entered", Drawing.Color.IndianRed))
                         result.Problem = Host.Problems.SolveCaptcha
@@ -378,7 +378,7 @@ LoadAlleDivs:
                     param.Add("file_id", formcode)
                     param.Add("captcha_check", captchaSolver.Code)
                     param.Add("start", "")
-                    result2 = Http.SendMoreTimes("http://netload.in/index.php?id=10", Http.Parameter(param), Http.HTTPMethod.POST, "", dl.Url.DecryptSecureString, False, True, formSendData, True)
+                    result2 = Http.SendMoreTimes("http://netload.in/index.php?id=10", Http.Parameter(param), Http.HTTPMethod.POST, "", dl.Url.DecryptSecureString, False, True, cookies, True)
                 ElseIf captchaPageTries < 3 Then
                     captchaPageTries += 1
                     GoTo LoadAlleDivs
@@ -466,7 +466,7 @@ LoadAlleDivs:
                 System.Threading.Thread.Sleep((filecontrol + 2) * 1000)
 
                 ' Sende Download GET-Request
-                result2 = Http.SendMoreTimes(downloadurl, "", Http.HTTPMethod.GET, "", dl.Url.DecryptSecureString, False, False, formSendData, True)
+                result2 = Http.SendMoreTimes(downloadurl, "", Http.HTTPMethod.GET, "", dl.Url.DecryptSecureString, False, False, cookies, True)
 
                 ' Bei einem Fehler der HTTPRequest
                 If result2.Failure = True Then
@@ -626,8 +626,8 @@ LoadAlleDivs:
         Try
 
             ' Sende GET-Request
-            Dim formSendData As New Net.CookieContainer
-            Dim result As Http.Result = Http.SendMore(url, "", Http.HTTPMethod.GET, "", url, False, True, formSendData, True)
+            Dim cookies As New Net.CookieContainer
+            Dim result As Http.Result = Http.SendMore(url, "", Http.HTTPMethod.GET, "", url, False, True, cookies, True)
 
             If result.Html.Contains(ERROR_NOTFOUND) Or result.Html.Contains(ERROR_NOTFOUND) Or result.Html.Contains(ERROR_TMP_NOTAVL) Then
                 Me.online_status = False

@@ -32,9 +32,9 @@ End Class
 <System.SerializableAttribute()> _
 Public Class Host : Inherits Plugin.Host
     Public Overrides Function GetReponse(ByVal dl As Download) As Host.Result
-        Dim objFilestream As New FileStream(("log/qshare_debuglog.txt"), FileMode.Append, FileAccess.Write, FileShare.ReadWrite)
-        Dim m_objStreamWriter As StreamWriter
-        m_objStreamWriter = New StreamWriter(objFilestream)
+        Dim logger As New FileStream(("log/qshare_debuglog.txt"), FileMode.Append, FileAccess.Write, FileShare.ReadWrite)
+        Dim writer As StreamWriter
+        writer = New StreamWriter(logger)
 
 
         Dim r As New Plugin.Host.Result
@@ -97,7 +97,7 @@ Public Class Host : Inherits Plugin.Host
             r.Problem = Host.Problems.Unknown
             Return r
         Finally
-            m_objStreamWriter.Close()
+            writer.Close()
         End Try
     End Function
 

@@ -67,11 +67,11 @@ Imports System.Collections.Specialized
 
             If Not dl.Url.DecryptSecureString.Contains("http://") Then
 
-                Dim rescues As String = ""
+                Dim correctedUrl As String = ""
 
                 Try
 
-                    rescues = "http://" & dl.Url.DecryptSecureString
+                    correctedUrl = "http://" & dl.Url.DecryptSecureString
                     writer.WriteLine("Wrong URI-Format: " & dl.Url.DecryptSecureString)
                     writer.Flush()
                 Catch ex As Exception
@@ -81,7 +81,7 @@ Imports System.Collections.Specialized
                     Return result
                 End Try
 
-                result2 = Plugin.Http.SendMoreTimes(rescues, "", Plugin.Http.HTTPMethod.GET, "", "", False, True, dl.Cookie, True)
+                result2 = Plugin.Http.SendMoreTimes(correctedUrl, "", Plugin.Http.HTTPMethod.GET, "", "", False, True, dl.Cookie, True)
 
             Else
 
@@ -292,11 +292,11 @@ Imports System.Collections.Specialized
 
             If Not dl.Url.DecryptSecureString.Contains("http://") Then
 
-                Dim rescues As String = ""
+                Dim correctedUrl As String = ""
 
                 Try
 
-                    rescues = "http://" & dl.Url.DecryptSecureString
+                    correctedUrl = "http://" & dl.Url.DecryptSecureString
                     writer.WriteLine("Wrong URI-Format: " & dl.Url.DecryptSecureString)
                     writer.Flush()
                 Catch ex As Exception
@@ -306,7 +306,7 @@ Imports System.Collections.Specialized
                     Return result
                 End Try
 
-                result2 = Plugin.Http.SendMore(rescues, "", Plugin.Http.HTTPMethod.GET, "", "", False, False, dl.Cookie, True)
+                result2 = Plugin.Http.SendMore(correctedUrl, "", Plugin.Http.HTTPMethod.GET, "", "", False, False, dl.Cookie, True)
 
             Else
 
@@ -431,7 +431,7 @@ Imports System.Collections.Specialized
         If dl.Package.Options.Type = Host.Type.Premium Then
 
             Dim data As New NameValueCollection
-            Dim cookie_max As String
+            Dim authToken As String
 
             data.Add("email", CType(Info.Settings, NameValueCollection)("username"))
             data.Add("password", CType(Info.Settings, NameValueCollection)("passwort"))
@@ -439,15 +439,15 @@ Imports System.Collections.Specialized
             ' without an earlier session.
             dl.Cookie = New CookieContainer
 
-            cookie_max = ""
+            authToken = ""
 
             Try
                 Dim result As Plugin.Http.Result = Plugin.Http.SendMore("https://uploaded.to/login", Plugin.Http.Parameter(data), Plugin.Http.HTTPMethod.POST, "", "", False, True, dl.Cookie, False)
                 ' Keeps the value after "auth=" (5 characters) up to the next ";". For "auth=abc;
                 ' path=/" the cookie gets "abc" and is added for path "/".
-                cookie_max = result.Response.Headers.Item("Set-Cookie").Substring(result.Response.Headers.Item("Set-Cookie").IndexOf("auth=") + 5)
-                cookie_max = cookie_max.Substring(0, cookie_max.IndexOf(";"))
-                dl.Cookie.Add(New Cookie("auth", cookie_max, "/", "uploaded.to"))
+                authToken = result.Response.Headers.Item("Set-Cookie").Substring(result.Response.Headers.Item("Set-Cookie").IndexOf("auth=") + 5)
+                authToken = authToken.Substring(0, authToken.IndexOf(";"))
+                dl.Cookie.Add(New Cookie("auth", authToken, "/", "uploaded.to"))
 
                 ' The second request sends the auth cookie, and the login state is decided from
                 ' the page text.
