@@ -39,20 +39,20 @@ Public Class Service
 
         ' 1. Zeile
         Do
-            i = Result_1.Html.IndexOf("href=" & Chr(34) & "get")
+            i = Result_1.Html.IndexOf("href=" & ControlChars.Quote & "get")
             If i = -1 Then Exit Do
 
-            Result_1.Html = Result_1.Html.Substring(Result_1.Html.IndexOf("href=" & Chr(34) & "get"))
+            Result_1.Html = Result_1.Html.Substring(Result_1.Html.IndexOf("href=" & ControlChars.Quote & "get"))
             ' Skipping the six characters of href=" moves past this entry, so the next search
             ' finds the following one.
-            Result_1.Html = Result_1.Html.Substring(Result_1.Html.IndexOf("href=" & Chr(34) & "get") + 6)
+            Result_1.Html = Result_1.Html.Substring(Result_1.Html.IndexOf("href=" & ControlChars.Quote & "get") + 6)
 
-            fileId = Result_1.Html.Substring(0, Result_1.Html.IndexOf(Chr(34) & ">"))
+            fileId = Result_1.Html.Substring(0, Result_1.Html.IndexOf(ControlChars.Quote & ">"))
             Result_2 = Http.SendMore("http://www.sprezer.com/" & fileId, "", Http.HTTPMethod.GET, "", Url, False, True, Http.cookie, True)
 
             ' Key
-            key = Result_2.Html.Substring(Result_2.Html.IndexOf("src=" & Chr(34)) + 5)
-            key = key.Substring(0, key.IndexOf(";" & Chr(34)))
+            key = Result_2.Html.Substring(Result_2.Html.IndexOf("src=" & ControlChars.Quote) + 5)
+            key = key.Substring(0, key.IndexOf(";" & ControlChars.Quote))
             ' Entities such as &#x68;&#x74 become the hex digits 6874 before being passed to
             ' HexToString.
             key = key.Replace("&#x", "")

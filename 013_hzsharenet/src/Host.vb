@@ -49,9 +49,9 @@
 
         ' Keeps the text after the last download link, skipping the six characters of href and its
         ' opening quote so it starts at the download path.
-        _http.Html = _http.Html.Substring(_http.Html.LastIndexOf("href=" & Chr(34) & "/download/") + 6)
+        _http.Html = _http.Html.Substring(_http.Html.LastIndexOf("href=" & ControlChars.Quote & "/download/") + 6)
         ' The path ends at the closing quote that is followed by a space and "s".
-        _download_url = _http.Html.Substring(0, _http.Html.IndexOf(Chr(34) & " s"))
+        _download_url = _http.Html.Substring(0, _http.Html.IndexOf(ControlChars.Quote & " s"))
         _http = Plugin.Http.SendMore("http://www.zshare.net" & _download_url, "download=1", Plugin.Http.HTTPMethod.POST, "", "http://www.zshare.net" & _download_url, False, True, dl.Cookie)
 
         ' Skipping the seven characters of "Array(" and its opening quote starts the text inside

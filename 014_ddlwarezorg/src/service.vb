@@ -56,7 +56,7 @@ Public Class service
             ' field.
             Do
                 ' The +30 skips the whole <form method="post" action=""> tag.
-                message = download.Html.Substring(download.Html.IndexOf("<form method=" & Chr(34) & "post" & Chr(34) & " action=" & Chr(34) & Chr(34) & ">") + 30)
+                message = download.Html.Substring(download.Html.IndexOf("<form method=" & ControlChars.Quote & "post" & ControlChars.Quote & " action=" & ControlChars.Quote & ControlChars.Quote & ">") + 30)
                 message = message.Substring(0, message.IndexOf("<input"))
 
 
@@ -69,7 +69,7 @@ Public Class service
                 message = message.Normalize.Substring(10)
 
 
-                If download.Html.Contains("<input type=" & Chr(34) & "text" & Chr(34) & " name=" & Chr(34) & "simple" & Chr(34) & ">") = True Then
+                If download.Html.Contains("<input type=" & ControlChars.Quote & "text" & ControlChars.Quote & " name=" & ControlChars.Quote & "simple" & ControlChars.Quote & ">") = True Then
                     cap = New captcha.Captcha("http://cryptload.info/cl-back.jpg", Me.Info, Plugin.Http.cookie)
                     cap.Message = message
 
@@ -94,14 +94,14 @@ Public Class service
             Dim strTmp As String
 
             ' "= Not True" makes this run while a dlid form remains.
-            Do Until download.Html.Contains("<form name=" & Chr(34) & "dlid") = Not True
+            Do Until download.Html.Contains("<form name=" & ControlChars.Quote & "dlid") = Not True
 
-                strTmp = download.Html.Substring(download.Html.IndexOf("<form name=" & Chr(34) & "dlid") + 30)
+                strTmp = download.Html.Substring(download.Html.IndexOf("<form name=" & ControlChars.Quote & "dlid") + 30)
                 strTmp = strTmp.Substring(0, strTmp.IndexOf("/form>"))
 
                 Id.Add(strTmp)
                 ' Cutting the page past this match lets the next pass find the next form.
-                download.Html = download.Html.Substring(download.Html.IndexOf("<form name=" & Chr(34) & "dlid") + 30)
+                download.Html = download.Html.Substring(download.Html.IndexOf("<form name=" & ControlChars.Quote & "dlid") + 30)
 
             Loop
 
@@ -118,7 +118,7 @@ Public Class service
 
         Dim strTmp As String
         ' The +20 skips <td valign="middle">, and the name ends at the first " <".
-        strTmp = download.Html.Substring(download.Html.IndexOf("<td valign=" & Chr(34) & "middle" & Chr(34) & ">") + 20)
+        strTmp = download.Html.Substring(download.Html.IndexOf("<td valign=" & ControlChars.Quote & "middle" & ControlChars.Quote & ">") + 20)
         strTmp = strTmp.Substring(0, strTmp.IndexOf(" <"))
 
         Return MyBase.ParsePackageName(strTmp)
